@@ -487,8 +487,8 @@ Exit_Function:
 					Else
 						' The Tab key is posted as a key-down and key-up pair, so it is handled
 						' after this handler returns and after the Enter key is suppressed.
-						lng_postret = lvcls_api.APIpostMessage(lvobj_form.Handle.ToInt32, &H100, vbKeyTab, 0)
-						lng_postret = lvcls_api.APIpostMessage(lvobj_form.Handle.ToInt32, &H101, vbKeyTab, 0)
+						lng_postret = lvcls_api.APIpostMessage(lvobj_form.Handle.ToInt32, &H100, Keys.Tab, 0)
+						lng_postret = lvcls_api.APIpostMessage(lvobj_form.Handle.ToInt32, &H101, Keys.Tab, 0)
 						KeyAscii = 0
 					End If
 				End If

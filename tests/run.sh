@@ -1,0 +1,8 @@
+#!/usr/bin/env bash
+# Builds KSP and its tests, then runs every test under Mono on a virtual X display.
+set -euo pipefail
+cd "$(dirname "$0")/.."
+dotnet build tests/KSP.Tests.vbproj -nologo -v q
+cd tests/bin/Debug/net48
+export MONO_IOMAP=all
+xvfb-run -a mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" KSP.Tests.dll -noshadow "$@"
