@@ -5,4 +5,4 @@ cd "$(dirname "$0")/.."
 dotnet build tests/KSP.Tests.vbproj -nologo -v q
 cd tests/bin/Debug/net48
 export MONO_IOMAP=all
-xvfb-run -a mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" KSP.Tests.dll -noshadow "$@"
+timeout 1200 xvfb-run -a mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" KSP.Tests.dll -noshadow -noappdomain "$@"
