@@ -91,6 +91,7 @@ Public Class z0database
             '***** IDがフルデータならオープン
             If Trim(vPstrID) = "" Then
                 lbln_idsw = True
+                lbln_idfound = True
             End If
 
             '***** ファイルをオープン
@@ -185,7 +186,7 @@ CONT_LOOP:
             Loop
 SKIP_INPUTSQLFILE:
 
-            '***** セクション指定なし、またはヒットなしならエラー
+            '***** 指定セクションのヒットなしならエラー
             If Not lbln_idfound Then
                 lsetError("SQLファイルに指定されたセクションが見つかりませんでした。" & vbCrLf _
                            & vbCrLf _
@@ -441,7 +442,39 @@ ERR_EXEC:
     Public Function doProcedure(ByVal vpstr_procId As String, _
                                 ByVal lngParamCnt As Integer, ByRef vntParamIds() As Object, ByRef vntParamValues() As Object, _
                                 ByVal lngResCnt As Integer, ByRef vntResIds() As Object, ByRef vntResValues() As Object) As Boolean
-        doProcedure = True
+        Dim lcls_cmd As Npgsql.NpgsqlCommand = Nothing
+        Dim lcls_rdr As Npgsql.NpgsqlDataReader = Nothing
+        Dim lstr_sql As String
+        Dim lint_i As Integer
+
+        doProcedure = False
+        Try
+            '***** 名前付き引数で呼び出す (値はパラメータで渡す)
+            lstr_sql = ""
+            For lint_i = 0 To lngParamCnt - 1
+                lstr_sql = lstr_sql & IIf(lint_i > 0, ", ", "") & vntParamIds(lint_i) & " => @" & vntParamIds(lint_i)
+            Next
+            lstr_sql = "SELECT * FROM " & vpstr_procId & "(" & lstr_sql & ")"
+            lcls_cmd = New Npgsql.NpgsqlCommand(lstr_sql, lvobj_db.clsConn, lvobj_db.clsTran)
+            For lint_i = 0 To lngParamCnt - 1
+                lcls_cmd.Parameters.AddWithValue(CStr(vntParamIds(lint_i)), vntParamValues(lint_i))
+            Next
+
+            '***** 結果の取得 (1行目の結果IDの列)
+            ReDim vntResValues(lngResCnt - 1)
+            lcls_rdr = lcls_cmd.ExecuteReader()
+            If lcls_rdr.Read() Then
+                For lint_i = 0 To lngResCnt - 1
+                    vntResValues(lint_i) = lcls_rdr.Item(CStr(vntResIds(lint_i)))
+                Next
+            End If
+            doProcedure = True
+        Catch ex As Exception
+            lsetErrorException()
+        Finally
+            If Not lcls_rdr Is Nothing Then lcls_rdr.Close()
+            If Not lcls_cmd Is Nothing Then lcls_cmd.Dispose()
+        End Try
 
         ' ログ出力
         lputLog("storedProcedure[" & vpstr_procId & "]", doProcedure)

@@ -100,15 +100,10 @@ ON_ERROR:
                              ByVal vpstr_value2 As String) As Integer
         On Error GoTo ON_ERROR
 
-        Dim ldtn_value As Date
-
-        '***** 時刻に変換
-        ldtn_value = TimeSerial(Val(Mid(vpstr_value2, 1, 2)) - Val(Mid(vpstr_value1, 1, 2)), _
-                                Val(Mid(vpstr_value2, 3, 2)) - Val(Mid(vpstr_value1, 3, 2)), _
-                                Val(Mid(vpstr_value2, 5, 2)) - Val(Mid(vpstr_value1, 5, 2)))
-
-        '***** 秒に変換
-        diffTime = CInt(ldtn_value.ToOADate * 24 * 60 * 60)
+        '***** 秒に変換 (Date は負にならないので時分秒の差から計算する)
+        diffTime = (Val(Mid(vpstr_value2, 1, 2)) - Val(Mid(vpstr_value1, 1, 2))) * 3600 _
+                 + (Val(Mid(vpstr_value2, 3, 2)) - Val(Mid(vpstr_value1, 3, 2))) * 60 _
+                 + (Val(Mid(vpstr_value2, 5, 2)) - Val(Mid(vpstr_value1, 5, 2)))
 
 ERR_DIFFTIME:
         On Error GoTo 0
@@ -181,6 +176,8 @@ ON_ERROR:
         If Not vpstr_wareki1 = "" Then
             lchar_gengo = vpstr_wareki1.Substring(0, 1)
             Select Case lchar_gengo
+                Case "R"
+                    lint_wareki_year = 2018
                 Case "H"
                     lint_wareki_year = 1988
                 Case "S"

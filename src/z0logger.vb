@@ -30,7 +30,7 @@ Public Class z0logger
             End If
 
             ' 出力文字列の編集
-            outputStr = Format(Now(), "yyyy/MM/dd hh:mm:ss") & "," & outputStr & vbCrLf
+            outputStr = Format(Now(), "yyyy/MM/dd HH:mm:ss") & "," & outputStr & vbCrLf
 
             ' ログ書込み
             System.IO.File.AppendAllText(lvstr_debug, outputStr, Encoding.GetEncoding("shift-jis"))

@@ -14,6 +14,28 @@ Public Class FoundationTests
     End Sub
 
     <Fact>
+    Public Sub DateArithmeticAndEras()
+        Dim lcls_date As New z0date
+        Assert.Equal(366, lcls_date.diffDate("20240101", "20250101"))
+        Assert.Equal(3661, lcls_date.diffTime("100000", "110101"))
+        Assert.Equal(-3661, lcls_date.diffTime("110101", "100000"))
+        Assert.Equal(1441, lcls_date.diffDatetimeMinute("202401012359", "202401030000"))
+        Assert.Equal("19950315", lcls_date.WarekitoSeireki8("H07.03.15"))
+        Assert.Equal("20240501", lcls_date.WarekitoSeireki8("R06.05.01"))
+        Assert.True(lcls_date.isSeiDate("2024", "2", "29"))
+        Assert.False(lcls_date.isSeiDate("2023", "2", "29"))
+        Assert.False(lcls_date.isTime("24", "00"))
+    End Sub
+
+    <Fact>
+    Public Sub ProcParamsRoundTrip()
+        Dim lcls_proc As New z0procUtils
+        Dim lstr_params() As String = Nothing
+        lcls_proc.getParams(lcls_proc.addParam(lcls_proc.addParam("", "a"), ""), lstr_params)
+        Assert.Equal({"a", ""}, lstr_params)
+    End Sub
+
+    <Fact>
     Public Sub FormTitleShowsTimeOnTwentyFourHourClock()
         Using lobj_form As New Form
             Dim lcls_form As New z0form

@@ -24,18 +24,13 @@ Public Class Win32Tests
 
     <Fact>
     Public Sub MissingAppIniIsReported()
-        Dim lstr_dir As String = IO.Directory.GetCurrentDirectory()
-        Dim lstr_temp As String = IO.Path.Combine(IO.Path.GetTempPath(), "ksp-noini")
-        IO.Directory.CreateDirectory(lstr_temp)
-        IO.Directory.SetCurrentDirectory(lstr_temp)
-        Try
-            Dim lcls_prop As New z0property
-            Dim lstr_value As String = ""
-            Assert.False(lcls_prop.getString("config", "system.name", lstr_value, "", True))
-            Assert.Contains("app.ini", lcls_prop.getLastError())
-        Finally
-            IO.Directory.SetCurrentDirectory(lstr_dir)
-        End Try
+        runInFolder("ksp-noini", Sub(lstr_temp) IO.File.Delete(IO.Path.Combine(lstr_temp, "app.ini")),
+                    Sub()
+                        Dim lcls_prop As New z0property
+                        Dim lstr_value As String = ""
+                        Assert.False(lcls_prop.getString("config", "system.name", lstr_value, "", True))
+                        Assert.Contains("app.ini", lcls_prop.getLastError())
+                    End Sub)
     End Sub
 
     <Fact>

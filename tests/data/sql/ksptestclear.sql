@@ -1,0 +1,1 @@
+DELETE FROM ksp_sample
