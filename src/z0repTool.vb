@@ -481,7 +481,7 @@ Public Class z0repTool
     Private Function leditInitparam(ByVal vplng_paramcount As Integer, _
                                     ByRef vpstr_params() As String) As Boolean
 
-        Dim lcls_utl As New z0repUtils
+        Dim lcls_utl As New z0procUtils
         Dim lng_count As Integer
         Dim lng_i As Integer
         Dim astr_params() As String

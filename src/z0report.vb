@@ -220,9 +220,9 @@ Err_Handler:
                         ) As Boolean
         On Error GoTo Err_Handler
 
-            ' strFilename at this index receives the output path; lcmdSaveDst reads it back at the
-            ' same index.
-            rPudtRpt.strFilename(vPlngPageNo) = lgetFilenameDst(rPudtRpt, vPlngPageNo)
+            ' strFilenameDst at this index receives the output path; lcmdSaveDst reads it back at
+            ' the same index.
+            rPudtRpt.strFilenameDst(vPlngPageNo) = lgetFilenameDst(rPudtRpt, vPlngPageNo)
             ' The destination is marked as not open, so the next NEWPAGE creates a new workbook
             ' instead of copying into the previous one.
             rPudtRpt.blnOpenDst = False
@@ -248,7 +248,7 @@ Err_Handler:
                         ) As Boolean
         On Error GoTo Err_Handler
 
-            If Not MclsApp.sSaveFile(rPudtRpt.udtApp, rPudtRpt.objDst, rPudtRpt.strFilename(vPlngPageNo)) Then Exit Function
+            If Not MclsApp.sSaveFile(rPudtRpt.udtApp, rPudtRpt.objDst, rPudtRpt.strFilenameDst(vPlngPageNo)) Then Exit Function
 
         lcmdSaveDst = True
 

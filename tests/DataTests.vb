@@ -4,7 +4,7 @@ Public Class DataTests
     Private Function lconnect() As z0database
         Dim lcls_db As New z0database
         Assert.True(lcls_db.connect(), lcls_db.getLastError())
-        Assert.True(lcls_db.executeFile("ksptestclear", "", ""), lcls_db.getLastError())
+        Assert.True(lcls_db.executeFile("dbtestclear", "", ""), lcls_db.getLastError())
         Return lcls_db
     End Function
 
@@ -12,7 +12,7 @@ Public Class DataTests
         Dim lcls_rs As New z0dbResultset
         Dim lcls_str As New z0string
         Dim lstr_names As String = ""
-        Assert.True(vpcls_db.openResultsetFile(lcls_rs, "ksptest", "selSample", lcls_str.addParam("0")), vpcls_db.getLastError())
+        Assert.True(vpcls_db.openResultsetFile(lcls_rs, "dbtest", "selSample", lcls_str.addParam("0")), vpcls_db.getLastError())
         Do Until vpcls_db.isEOF(lcls_rs)
             lstr_names = lstr_names & vpcls_db.getStringValue(lcls_rs, "NAME") & ";"
             vpcls_db.moveNext(lcls_rs)
@@ -27,11 +27,11 @@ Public Class DataTests
         Dim lcls_str As New z0string
         Dim lstr_param As String = lcls_str.addParam("1")
         lstr_param = lcls_str.addParam(lstr_param, lcls_db.getSqlString("O'Neil"))
-        Assert.True(lcls_db.executeFile("ksptest", "insSample", lstr_param), lcls_db.getLastError())
+        Assert.True(lcls_db.executeFile("dbtest", "insSample", lstr_param), lcls_db.getLastError())
         Assert.True(lcls_db.execute("INSERT INTO ksp_sample VALUES (2, " & lcls_db.getSqlLong("") & ")"))
 
         Dim lcls_rs As New z0dbResultset
-        Assert.True(lcls_db.openResultsetFile(lcls_rs, "ksptest", "selSample", lcls_str.addParam("1")))
+        Assert.True(lcls_db.openResultsetFile(lcls_rs, "dbtest", "selSample", lcls_str.addParam("1")))
         Assert.Equal(2, lcls_db.getColCount(lcls_rs))
         Assert.Equal("name", lcls_db.getColName(lcls_rs, 1))
         Assert.Equal(1, lcls_db.getLongValue(lcls_rs, "ID"))
@@ -42,7 +42,7 @@ Public Class DataTests
         Assert.True(lcls_db.isEOF(lcls_rs))
         lcls_db.closeResultset(lcls_rs)
 
-        Assert.False(lcls_db.openResultsetFile(lcls_rs, "ksptest", "noSection", ""))
+        Assert.False(lcls_db.openResultsetFile(lcls_rs, "dbtest", "noSection", ""))
         Assert.Contains("noSection", lcls_db.getLastError())
         Assert.False(lcls_db.execute("SELECT * FROM no_such_table"))
         Assert.Contains("no_such_table", lcls_db.getLastError())
