@@ -431,7 +431,7 @@ FILTER_END:
         Set(ByVal Value As Object)
 
             lvobj_control = Value
-            lvstr_ctrl_name = Value.Name
+            lvstr_ctrl_name = If(TypeOf Value Is CommonDialog, Value.Tag, Value.Name)
 
             ' Components without a BackColor, such as a timer, raise an error here that is
             ' skipped, which leaves lvlng_initBackColor as it was.
@@ -1398,9 +1398,35 @@ FILTER_END:
 
         Select Case lvint_ctrl_type
             Case LE_CTRLTYPE.eSpread
-
+                ' 昇順のバブルソート。キーが前の行より小さい行は、全列の値を前の行と入れ替える
+                lngSize = lvobj_spread.RowCount
+                If lvobj_spread.AllowUserToAddRows Then lngSize = lngSize - 1
+                lngSize2 = lvobj_spread.ColumnCount
+                For lngLoop = 1 To lngSize - 1
+                    For lngLoop2 = lngSize - 1 To lngLoop Step -1
+                        strTemp = lgetListSortKey(lngLoop2 + 1, vpstr_params)
+                        If strTemp < lgetListSortKey(lngLoop2, vpstr_params) Then
+                            For lngCol As Integer = 0 To lngSize2 - 1
+                                Dim objValue As Object = lvobj_spread(lngCol, lngLoop2).Value
+                                lvobj_spread(lngCol, lngLoop2).Value = lvobj_spread(lngCol, lngLoop2 - 1).Value
+                                lvobj_spread(lngCol, lngLoop2 - 1).Value = objValue
+                            Next
+                        End If
+                    Next
+                Next
         End Select
     End Sub
+
+    ''' <summary>
+    ''' The sort key of a row: the fields' values joined by Chr(0), so keys order field by field.
+    ''' </summary>
+    Private Function lgetListSortKey(ByVal vplng_row As Integer, ByRef vpstr_fields() As String) As String
+        Dim i As Integer
+        lgetListSortKey = ""
+        For i = 0 To UBound(vpstr_fields)
+            lgetListSortKey = lgetListSortKey & lvobj_spread.getString(vplng_row, vpstr_fields(i)) & vbNullChar
+        Next
+    End Function
 
     Public Sub setListComboClear(ByVal vplng_row As Integer, ByVal vpstr_field As String)
         Select Case lvint_ctrl_type
@@ -1713,7 +1739,7 @@ MAIN_EXIT:
 
         Select Case lvint_ctrl_type
             Case LE_CTRLTYPE.eSpread
-                getListCellVisibled = Me.lvobj_spread.Columns(i_colindex).Visible
+                getListCellVisibled = Me.lvobj_spread.Columns(i_colindex - 1).Visible
         End Select
     End Function
 

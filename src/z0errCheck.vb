@@ -103,16 +103,16 @@ Friend Class z0errCheck
                     If lvstr_value1 = lvstr_value2 Then Exit Do
 
                 Case ">"
-                    If lvstr_value1 < lvstr_value2 Then Exit Do
-
-                Case "<"
-                    If lvstr_value1 > lvstr_value2 Then Exit Do
-
-                Case ">="
                     If lvstr_value1 <= lvstr_value2 Then Exit Do
 
-                Case "<="
+                Case "<"
                     If lvstr_value1 >= lvstr_value2 Then Exit Do
+
+                Case ">="
+                    If lvstr_value1 < lvstr_value2 Then Exit Do
+
+                Case "<="
+                    If lvstr_value1 > lvstr_value2 Then Exit Do
 
                 ' An unknown operator makes the condition false. The conditional checks that call
                 ' this then pass without checking anything.
@@ -986,10 +986,10 @@ Friend Class z0errCheck
         lvbln_success = False
         Do
             If lvstr_value <> "" Then
-                lvcls_str.getMultiline(lvstr_value, lvlng_max_line, _
+                lvcls_str.getMultiline(lvstr_value, lvlng_max_character, _
                     lvlng_line_count, lvstr_array)
 
-                If lvlng_line_count > lvlng_max_character Then Exit Do
+                If lvlng_line_count > lvlng_max_line Then Exit Do
             End If
 
             lvbln_success = True

@@ -261,7 +261,7 @@ Exit_Function:
 		
 		ReDim Preserve lvcls_controls(I)
 		lvcls_controls(I) = New z0control
-		lvcol_controls.Add(lvcls_controls(I), objItem.Name)
+		lvcol_controls.Add(lvcls_controls(I), If(TypeOf objItem Is CommonDialog, objItem.Tag, objItem.Name))
 		lvcls_controls(I).thisObject = objItem
 		lvcls_controls(I).parentClass = Me
 		lvcls_controls(I).parentForm = lvobj_form
@@ -1606,7 +1606,7 @@ ERR_trap:
         I = I + 1
         ReDim Preserve lvcls_controls(I)
         lvcls_controls(I) = New z0control
-        lvcol_controls.Add(lvcls_controls(I), oValue.Name)
+        lvcol_controls.Add(lvcls_controls(I), If(TypeOf oValue Is CommonDialog, oValue.Tag, oValue.Name))
         lvcls_controls(I).thisObject = oValue
         lvcls_controls(I).parentClass = Me
         lvcls_controls(I).parentForm = lvobj_form

@@ -22,16 +22,13 @@ Public Module TestSupport
     End Sub
 
     ' Shows the form with Application.Run and runs each step from a timer, one step a tick, then
-    ' closes the form. An open message box is closed first and its text kept in gvcol_messages.
-    ' A failed step closes the form at once and is raised again here.
+    ' closes the form. Message boxes are closed meanwhile (closeMessagesDuring). A failed step
+    ' closes the form at once and is raised again here.
     Public Sub runForm(ByVal vpobj_form As Form, ByVal ParamArray vpobj_steps() As Action)
         Dim lobj_timer As New Timer With {.Interval = 300}
         Dim llng_step As Integer = 0
         Dim lobj_error As Exception = Nothing
-        gvcol_messages.Clear()
-        gvcol_captions.Clear()
         AddHandler lobj_timer.Tick, Sub()
-                                        If closeMessageBox() Then Exit Sub
                                         Try
                                             If llng_step < vpobj_steps.Length Then
                                                 llng_step += 1
@@ -43,11 +40,9 @@ Public Module TestSupport
                                         End Try
                                         lobj_timer.Stop()
                                         vpobj_form.Close()
-                                        Do While closeMessageBox()
-                                        Loop
                                     End Sub
         lobj_timer.Start()
-        Application.Run(vpobj_form)
+        closeMessagesDuring(Sub() Application.Run(vpobj_form))
         lobj_timer.Dispose()
         If lobj_error IsNot Nothing Then Throw New Exception(lobj_error.Message, lobj_error)
     End Sub
