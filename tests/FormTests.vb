@@ -60,6 +60,7 @@ Public Class FormTests
                     Assert.Equal(CStr(DateDiff(DateInterval.Year, #5/1/2019#, Today) + If(Today < DateSerial(Today.Year, 5, 1), -1, 0)), lobj_form.txtAge.Text)
                     Assert.Equal(CStr(Today.Year), lobj_form.txtNow.Text)
                     Assert.Equal("second", lobj_form.gvcls_form.getListPropString("grdList", 2, "name"))
+                    Assert.Equal("2025", lobj_form.txtHour.Text)
                     lobj_form.txtMemo.Text = ""
                     lobj_form.btnSave.PerformClick()
                     Assert.Equal("memo 1", lobj_form.txtMemo.Text)
@@ -227,6 +228,7 @@ Public Class FormTests
         AddHandler lobj_picker.Tick, Sub()
                                          Dim lobj_flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
                                          Dim lobj_name As ComboBox = GetType(FileDialog).GetField("fileNameComboBox", lobj_flags).GetValue(lobj_form.dlgOpen)
+                                         If lobj_name.FindForm() Is Nothing OrElse Not lobj_name.FindForm().Visible Then Exit Sub
                                          lobj_name.Text = lstr_file
                                          CType(GetType(FileDialog).GetField("openSaveButton", lobj_flags).GetValue(lobj_form.dlgOpen), Button).PerformClick()
                                          lobj_picker.Stop()

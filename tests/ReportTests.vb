@@ -96,6 +96,7 @@ Public Class ReportTests
         Dim lcls_rep As New z0report
         Dim lcls_info As New z0repInfo
         Assert.True(lcls_rep.initReport(lcls_info, "KSPTEST"))
+        Assert.True(lcls_rep.setFilename(lcls_info, "MISSING"))
         Assert.True(lcls_rep.openDat(lcls_info))
         Assert.True(lcls_rep.putCmdNewPage(lcls_info, "NOSHEET"))
         Assert.True(lcls_rep.putCmdSetValue(lcls_info, 1, 1, "x"))

@@ -1,0 +1,7 @@
+#!/usr/bin/env bash
+# Builds and starts KSP's example form (needs the database of .ci/db-setup and an X display).
+set -euo pipefail
+cd "$(dirname "$0")"
+dotnet build KSPExample.vbproj -nologo -v q
+cd bin/Debug/net48
+MONO_IOMAP=all exec mono KSPExample.exe
