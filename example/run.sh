@@ -4,4 +4,4 @@ set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build KSPExample.vbproj -nologo -v q
 cd bin/Debug/net48
-MONO_IOMAP=all exec mono KSPExample.exe
+MONO_IOMAP=all LANG=ja_JP.UTF-8 exec mono KSPExample.exe

@@ -333,7 +333,8 @@ L1:
 
         ' In this format nn means minutes. If the call fails, rpstr_value keeps its old value and
         ' no message is stored.
-        rpstr_value = VB6.Format(FileDateTime(vpstr_filename), "yyyy/mm/dd hh:nn:ss")
+        ' "/" separates on Windows too, and Mono's FileDateTime takes no "\" (MONO_IOMAP).
+        rpstr_value = VB6.Format(FileDateTime(Replace(vpstr_filename, "\", "/")), "yyyy/mm/dd hh:nn:ss")
 
         getTimestamp = True
 

@@ -20,7 +20,14 @@ Public Class FormTests
                     lcls_form.setChanged(True)
                     Assert.EndsWith(" (*)", lobj_form.Text)
                     Assert.StartsWith("Test  - " & Now.ToString("yyyy/MM/dd"), lobj_form.Text)
+                    Assert.Equal("activated", lobj_form.txtTick.Text)
+                    lcls_form.doMinimized()
+                End Sub,
+                Sub()
+                    Assert.Equal(FormWindowState.Minimized, lobj_form.WindowState)
                     lcls_form.doNormalize()
+                End Sub,
+                Sub()
                     Assert.Equal(FormWindowState.Normal, lobj_form.WindowState)
                     lcls_form.setEnabled(False)
                     Assert.False(lobj_form.Enabled)
@@ -61,6 +68,12 @@ Public Class FormTests
                     Assert.Equal(CStr(Today.Year), lobj_form.txtNow.Text)
                     Assert.Equal("second", lobj_form.gvcls_form.getListPropString("grdList", 2, "name"))
                     Assert.Equal("2025", lobj_form.txtHour.Text)
+                    lobj_form.txtYear.Text = "2024" : lobj_form.txtMonth.Text = "2"
+                    lobj_form.btnCalc.PerformClick()
+                    Assert.Equal("20240229", lobj_form.txtMinute.Text)
+                    lobj_form.txtYear.Text = "2023"
+                    lobj_form.btnCalc.PerformClick()
+                    Assert.Equal("20230228", lobj_form.txtMinute.Text)
                     lobj_form.txtMemo.Text = ""
                     lobj_form.btnSave.PerformClick()
                     Assert.Equal("memo 1", lobj_form.txtMemo.Text)
@@ -75,7 +88,7 @@ Public Class FormTests
         Dim lobj_form As TestForm = lopenForm()
         Dim lobj_cases As New List(Of Tuple(Of String, String, String, String))
         ' section, failing values, passing values (field=value;...), message of the failure
-        lobj_cases.Add(Tuple.Create("Required", "txtName=", "txtName=a", "Nameを入力してください。"))
+        lobj_cases.Add(Tuple.Create("Required", "txtName=", "txtName=a", "得意先を入力してください。"))
         lobj_cases.Add(Tuple.Create("Anyone", "txtName=;txtCode=", "txtCode=1", "Name or codeのいずれかを入力してください。"))
         lobj_cases.Add(Tuple.Create("Num", "txtNow=1.25", "txtNow=1.5", "Amountは数値(小数1桁まで)で入力してください。"))
         lobj_cases.Add(Tuple.Create("Numrange", "txtNow=100.5", "txtNow=100", "Amountは1から100の範囲で入力してください。"))

@@ -13,10 +13,16 @@ Public Class Win32Tests
 
         IO.File.Delete("conf/written.ini")
         Assert.True(lcls_prop.setString("sec", "key", "値1", "written.ini"))
-        Assert.True(lcls_prop.setString("sec", "key", "値2", "written.ini"))
+        Assert.True(lcls_prop.setString("sec", "key", "令和七年も宜しく", "written.ini"))
         Assert.True(lcls_prop.getString("sec", "key", lstr_value, "written.ini"))
-        Assert.Equal("値2", lstr_value)
-        Assert.Equal("[sec]" & vbCrLf & "key=値2" & vbCrLf, IO.File.ReadAllText("conf/written.ini", Text.Encoding.GetEncoding("shift_jis")))
+        Assert.Equal("令和七年も宜しく", lstr_value)
+        Assert.Equal("[sec]" & vbCrLf & "key=令和七年も宜しく" & vbCrLf, IO.File.ReadAllText("conf/written.ini"))
+        ' the same value through the rule-file reader (z0file)
+        Dim llng_count As Integer
+        Dim lstr_keys() As String = Nothing
+        Dim lstr_values() As String = Nothing
+        Assert.True(lcls_prop.getSectionStrings("sec", llng_count, lstr_keys, lstr_values, "written.ini"))
+        Assert.Equal({"令和七年も宜しく"}, lstr_values.Take(llng_count))
 
         Assert.False(lcls_prop.getString("config", "nokey", lstr_value, "", True))
         Assert.Contains("nokey", lcls_prop.getLastError())
@@ -58,20 +64,32 @@ Public Class Win32Tests
         Assert.True(lcls_api.APIwaitObject(llng_handle))
         Assert.True(lcls_api.APIcloseEvent(llng_other))
         Assert.True(lcls_api.APIcloseEvent(llng_handle))
+        ' gone with its last handle: created again, it starts unset and a wait blocks until set
+        Assert.True(lcls_api.APIcreateEvent(llng_handle, "ksp-test-event"))
+        Dim lobj_wait As Task = Task.Run(Sub() Call (New z0api).APIwaitObject(llng_handle))
+        Assert.False(lobj_wait.Wait(300))
+        Assert.True(lcls_api.APIactiveEvent(llng_handle))
+        Assert.True(lobj_wait.Wait(5000))
+        Assert.True(lcls_api.APIcloseEvent(llng_handle))
     End Sub
 
     <Fact>
     Public Sub FileCopied()
         Dim lcls_file As New z0file
         IO.File.WriteAllText("copy-src.txt", "abc")
-        Assert.True(lcls_file.copyFile("copy-dst.txt", "copy-src.txt"))
-        Assert.Equal("abc", IO.File.ReadAllText("copy-dst.txt"))
-        Assert.False(lcls_file.copyFile("copy-dst.txt", "no-such-file.txt"))
+        IO.Directory.CreateDirectory("work")
+        Assert.True(lcls_file.copyFile("work\copy-dst.txt", "copy-src.txt"))
+        Assert.Equal("abc", IO.File.ReadAllText("work/copy-dst.txt"))
+        Assert.False(lcls_file.copyFile("work\copy-dst.txt", "no-such-file.txt"))
+        IO.File.SetLastWriteTime("work/copy-dst.txt", #5/1/2019 2:07:09 PM#)
+        Dim lstr_time As String = ""
+        Assert.True(lcls_file.getTimestamp("work\copy-dst.txt", lstr_time))
+        Assert.Equal("2019/05/01 14:07:09", lstr_time)
     End Sub
 
     <Fact>
     Public Sub EnterAndKeyEventsMoveTheFocus()
-        Dim lobj_form As New Form With {.Name = "frmTest"}
+        Dim lobj_form As New Form With {.Name = "frmPlain"}
         Dim lobj_first As New TextBox With {.Name = "txtFirst", .TabIndex = 0}
         Dim lobj_second As New TextBox With {.Name = "txtSecond", .TabIndex = 1, .Top = 30}
         lobj_form.Controls.Add(lobj_first)
@@ -90,7 +108,7 @@ Public Class Win32Tests
 
     <Fact>
     Public Sub CaptureControlCopiesTheFormPixels()
-        Dim lobj_form As New Form With {.Name = "frmTest", .ClientSize = New Size(120, 80)}
+        Dim lobj_form As New Form With {.Name = "frmPlain", .ClientSize = New Size(120, 80)}
         lobj_form.Controls.Add(New Panel With {.BackColor = Color.Red, .Size = New Size(60, 80)})
         Dim lcls_form As New z0form
         lcls_form.thisObject = lobj_form
@@ -109,7 +127,7 @@ Public Class Win32Tests
         Dim lstr_dir As String = IO.Path.Combine(Environment.GetEnvironmentVariable("HOME"), "PDF")
         IO.Directory.CreateDirectory(lstr_dir)
         Dim llng_before As Integer = IO.Directory.GetFiles(lstr_dir, "*.pdf").Length
-        Dim lobj_form As New Form With {.Name = "frmTest", .ClientSize = New Size(120, 80)}
+        Dim lobj_form As New Form With {.Name = "frmPlain", .ClientSize = New Size(120, 80)}
         Dim lcls_form As New z0form
         lcls_form.thisObject = lobj_form
         runForm(lobj_form, Sub() Assert.True(lcls_form.PrintForm()))

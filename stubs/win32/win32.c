@@ -3,13 +3,13 @@
  * Declare/DllImport (z0api.vb, z0file.vb, z0form.vb). Windows is the host that can't be had
  * under Mono on Linux: this library exports the called functions under their Windows names,
  * mapped by the <dllmap> entries of KSP.dll.config, and does their work on this system.
- * INI files are Shift-JIS as on the original system; Mono hands strings over as UTF-8.
+ * INI files are UTF-8, as Mono's VB runtime reads and writes text files; Mono hands strings over
+ * as UTF-8 too, so they are read and written as they are.
  */
 #include <ctype.h>
 #include <dlfcn.h>
 #include <errno.h>
 #include <fcntl.h>
-#include <iconv.h>
 #include <semaphore.h>
 #include <stdint.h>
 #include <stdio.h>
@@ -71,30 +71,11 @@ static char *unix_path(const char *path)
     return p;
 }
 
-static char *convert(const char *text, size_t len, const char *to, const char *from, size_t *outlen)
-{
-    iconv_t cd = iconv_open(to, from);
-    size_t cap = len * 4 + 4, left = cap;
-    char *out = malloc(cap), *dst = out, *src = (char *)text;
-    size_t srcleft = len;
-    if (cd == (iconv_t)-1 || iconv(cd, &src, &srcleft, &dst, &left) == (size_t)-1) {
-        /* not valid in the source code page: kept as it is */
-        memcpy(out, text, len);
-        dst = out + len;
-    }
-    if (cd != (iconv_t)-1)
-        iconv_close(cd);
-    *dst = 0;
-    *outlen = dst - out;
-    return out;
-}
-
 static char *read_ini(const char *file)
 {
-    char *path = unix_path(file), *data, *text;
+    char *path = unix_path(file), *data;
     FILE *f = fopen(path, "rb");
     long size;
-    size_t len;
     free(path);
     if (!f)
         return NULL;
@@ -104,22 +85,18 @@ static char *read_ini(const char *file)
     data = malloc(size + 1);
     size = fread(data, 1, size, f);
     fclose(f);
-    text = convert(data, size, "UTF-8", "CP932", &len);
-    free(data);
-    return text;
+    data[size] = 0;
+    return data;
 }
 
 static int write_ini(const char *file, const char *text)
 {
-    char *path = unix_path(file), *data;
-    size_t len;
+    char *path = unix_path(file);
     FILE *f = fopen(path, "wb");
     free(path);
     if (!f)
         return 0;
-    data = convert(text, strlen(text), "CP932", "UTF-8", &len);
-    fwrite(data, 1, len, f);
-    free(data);
+    fwrite(text, 1, strlen(text), f);
     fclose(f);
     return 1;
 }
@@ -344,24 +321,27 @@ int CopyFileA(const char *from, const char *to, int fail_if_exists)
 
 /* named events, shared between processes: a POSIX named semaphore holds 1 while signalled */
 static sem_t *events[MAX_HANDLES];
+static char *event_names[MAX_HANDLES];
 
-static int new_handle(sem_t *sem)
+static int new_handle(sem_t *sem, const char *sname)
 {
     int i;
     for (i = 1; i < MAX_HANDLES; i++)
         if (!events[i]) {
             events[i] = sem;
+            event_names[i] = strdup(sname);
             return i;
         }
     sem_close(sem);
     return 0;
 }
 
-static sem_t *open_event(const char *name, int create, int initial)
+/* sname receives the semaphore's name (256 bytes) */
+static sem_t *open_event(const char *name, int create, int initial, char *sname)
 {
-    char sname[256], *c;
+    char *c;
     sem_t *sem;
-    snprintf(sname, sizeof sname, "/ksp_event_%s", name ? name : "");
+    snprintf(sname, 256, "/ksp_event_%s", name ? name : "");
     for (c = sname + 1; *c; c++)
         if (*c == '/')
             *c = '_';
@@ -375,16 +355,18 @@ static sem_t *open_event(const char *name, int create, int initial)
 
 int CreateEventA(void *attributes, int manual_reset, int initial_state, const char *name)
 {
-    sem_t *sem = open_event(name, 1, initial_state);
+    char sname[256];
+    sem_t *sem = open_event(name, 1, initial_state, sname);
     keep_for_copy_back(name);
-    return sem ? new_handle(sem) : 0;
+    return sem ? new_handle(sem, sname) : 0;
 }
 
 int OpenEventA(unsigned int access, int inherit, const char *name)
 {
-    sem_t *sem = open_event(name, 0, 0);
+    char sname[256];
+    sem_t *sem = open_event(name, 0, 0, sname);
     keep_for_copy_back(name);
-    return sem ? new_handle(sem) : 0;
+    return sem ? new_handle(sem, sname) : 0;
 }
 
 int SetEvent(int handle)
@@ -428,12 +410,21 @@ unsigned int WaitForSingleObject(int handle, unsigned int ms)
 
 int CloseHandle(int handle)
 {
+    int i, last = 1;
     if (handle <= 0 || handle >= MAX_HANDLES || !events[handle]) {
         last_error = ERROR_INVALID_HANDLE;
         return 0;
     }
+    for (i = 1; i < MAX_HANDLES; i++)
+        if (i != handle && event_names[i] && strcmp(event_names[i], event_names[handle]) == 0)
+            last = 0;
+    /* as on Windows, a named event goes with the last handle to it (here: in this process) */
+    if (last)
+        sem_unlink(event_names[handle]);
     sem_close(events[handle]);
+    free(event_names[handle]);
     events[handle] = NULL;
+    event_names[handle] = NULL;
     return 1;
 }
 
