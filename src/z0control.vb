@@ -1404,8 +1404,7 @@ FILTER_END:
                 lngSize2 = lvobj_spread.ColumnCount
                 For lngLoop = 1 To lngSize - 1
                     For lngLoop2 = lngSize - 1 To lngLoop Step -1
-                        strTemp = lgetListSortKey(lngLoop2 + 1, vpstr_params)
-                        If strTemp < lgetListSortKey(lngLoop2, vpstr_params) Then
+                        If lcompareListRows(lngLoop2 + 1, lngLoop2, vpstr_params) < 0 Then
                             For lngCol As Integer = 0 To lngSize2 - 1
                                 Dim objValue As Object = lvobj_spread(lngCol, lngLoop2).Value
                                 lvobj_spread(lngCol, lngLoop2).Value = lvobj_spread(lngCol, lngLoop2 - 1).Value
@@ -1418,13 +1417,23 @@ FILTER_END:
     End Sub
 
     ''' <summary>
-    ''' The sort key of a row: the fields' values joined by Chr(0), so keys order field by field.
+    ''' Compares two rows field by field: as numbers where both values are numeric, as text
+    ''' otherwise. Below zero when the first row comes before the second.
     ''' </summary>
-    Private Function lgetListSortKey(ByVal vplng_row As Integer, ByRef vpstr_fields() As String) As String
+    Private Function lcompareListRows(ByVal vplng_row1 As Integer, ByVal vplng_row2 As Integer, ByRef vpstr_fields() As String) As Integer
         Dim i As Integer
-        lgetListSortKey = ""
+        Dim lstr_value1 As String
+        Dim lstr_value2 As String
+        lcompareListRows = 0
         For i = 0 To UBound(vpstr_fields)
-            lgetListSortKey = lgetListSortKey & lvobj_spread.getString(vplng_row, vpstr_fields(i)) & vbNullChar
+            lstr_value1 = lvobj_spread.getString(vplng_row1, vpstr_fields(i))
+            lstr_value2 = lvobj_spread.getString(vplng_row2, vpstr_fields(i))
+            If IsNumeric(lstr_value1) And IsNumeric(lstr_value2) Then
+                lcompareListRows = CDbl(lstr_value1).CompareTo(CDbl(lstr_value2))
+            Else
+                lcompareListRows = StrComp(lstr_value1, lstr_value2, CompareMethod.Binary)
+            End If
+            If lcompareListRows <> 0 Then Exit Function
         Next
     End Function
 

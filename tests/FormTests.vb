@@ -164,14 +164,14 @@ Public Class FormTests
         runForm(lobj_form,
                 Sub()
                     Assert.Equal(3, lcls_form.getListPropCount("grdList"))
-                    For Each lobj_row In {"3,c,30", "1,b,10", "2,b,20"}.Select(Function(v, i) Tuple.Create(i + 1, v.Split(","c)))
+                    For Each lobj_row In {"3,c,5", "2,b,100", "1,b,20"}.Select(Function(v, i) Tuple.Create(i + 1, v.Split(","c)))
                         lcls_form.setListPropString("grdList", lobj_row.Item1, "code", lobj_row.Item2(0))
                         lcls_form.setListPropString("grdList", lobj_row.Item1, "name", lobj_row.Item2(1))
                         lcls_form.setListPropLong("grdList", lobj_row.Item1, "amount", CInt(lobj_row.Item2(2)))
                     Next
                     Assert.True(lcls_form.setListPropSort("grdList", "name", "amount"))
                     Assert.Equal({"1", "2", "3"}, Enumerable.Range(1, 3).Select(Function(r) lcls_form.getListPropString("grdList", r, "code")))
-                    Assert.Equal(20.0, lcls_form.getListPropDouble("grdList", 2, "amount"))
+                    Assert.Equal(100.0, lcls_form.getListPropDouble("grdList", 2, "amount"))
                     Assert.True(lcls_form.setListPropColVisible("grdList", "name", False))
                     Assert.False(lcls_form.getListCellVisibled("grdList", "name"))
                     Assert.True(lcls_form.getListCellVisibled("grdList", "amount"))

@@ -62,6 +62,10 @@ Public Class ReportTests
         Assert.Equal(FillPattern.NoFill, vpobj_sheet.GetRow(4).GetCell(2).CellStyle.FillPattern)
         Assert.Equal(FillPattern.SolidForeground, vpobj_sheet.GetRow(5).GetCell(2).CellStyle.FillPattern)
         Assert.Equal("#,##0", vpobj_sheet.GetRow(5).GetCell(2).CellStyle.GetDataFormatString())
+        ' the template sheet's print area, and no name left over from the template's other sheet
+        Dim lobj_book As IWorkbook = vpobj_sheet.Workbook
+        Assert.Equal("'" & vpobj_sheet.SheetName & "'!$A$1:$D$6", lobj_book.GetPrintArea(lobj_book.GetSheetIndex(vpobj_sheet)))
+        Assert.Equal(lobj_book.NumberOfSheets, lobj_book.NumberOfNames)
     End Sub
 
     <Fact>

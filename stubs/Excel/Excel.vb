@@ -3,6 +3,7 @@
 ' workbook work is handed to NPOI (HSSF, .xls). The printer is a device: PrintOut prints nothing.
 Imports System.IO
 Imports System.Runtime.InteropServices
+Imports System.Text.RegularExpressions
 Imports NPOI.HSSF.UserModel
 Imports NPOI.SS.UserModel
 
@@ -205,8 +206,10 @@ Public Class Worksheet
     End Property
 
     ' With no place given the copy becomes a new workbook; else it goes before or after a sheet.
+    ' Each sheet keeps its own print area, the copy that of its source sheet.
     Public Sub Copy(Optional ByVal Before As Object = Nothing, Optional ByVal After As Object = Nothing)
         Dim lobj_app As Application = lvobj_book.lvobj_app
+        Dim lcol_areas As Dictionary(Of String, String)
         If Before Is Nothing And After Is Nothing Then
             Dim lobj_new As HSSFWorkbook
             Using lobj_stream As New MemoryStream
@@ -214,14 +217,18 @@ Public Class Worksheet
                 lobj_stream.Position = 0
                 lobj_new = New HSSFWorkbook(lobj_stream)
             End Using
+            lcol_areas = takePrintAreas(lobj_new)
             For i As Integer = lobj_new.NumberOfSheets - 1 To 0 Step -1
                 If i <> Index - 1 Then lobj_new.RemoveSheetAt(i)
             Next
+            putPrintAreas(lobj_new, lcol_areas)
             lobj_app.addBook(lobj_new, Nothing)
             Exit Sub
         End If
         Dim lobj_place As Worksheet = If(After, Before)
         Dim lobj_dest As HSSFWorkbook = lobj_place.lvobj_book.lvobj_book
+        Dim lstr_area As String = lvobj_book.lvobj_book.GetPrintArea(Index - 1)
+        lcol_areas = takePrintAreas(lobj_dest)
         Dim lstr_name As String = Name
         Dim llng_no As Integer = 2
         Do While lobj_dest.GetSheet(lstr_name) IsNot Nothing
@@ -235,7 +242,31 @@ Public Class Worksheet
             CType(lvobj_sheet, HSSFSheet).CopyTo(lobj_dest, lstr_name, True, True)
         End If
         lobj_dest.SetSheetOrder(lstr_name, lobj_place.Index - 1 + If(After Is Nothing, 0, 1))
+        If lstr_area IsNot Nothing Then lcol_areas(lstr_name) = Regex.Replace(lstr_area, "[^,]*!", "")
+        putPrintAreas(lobj_dest, lcol_areas)
         lobj_app.ActiveWorkbook = lobj_place.lvobj_book
+    End Sub
+
+    ' NPOI keeps print areas as names by sheet number, which removing, cloning and moving sheets
+    ' do not follow: Copy takes them out first (by sheet name, ranges without the sheet) and puts
+    ' them back after.
+    Private Shared Function takePrintAreas(ByVal vpobj_book As HSSFWorkbook) As Dictionary(Of String, String)
+        Dim lcol_areas As New Dictionary(Of String, String)
+        For i As Integer = vpobj_book.NumberOfNames - 1 To 0 Step -1
+            Dim lobj_name As IName = vpobj_book.GetNameAt(i)
+            If lobj_name.NameName = "Print_Area" Then
+                lcol_areas(vpobj_book.GetSheetName(lobj_name.SheetIndex)) = Regex.Replace(lobj_name.RefersToFormula, "[^,]*!", "")
+                vpobj_book.RemoveName(i)
+            End If
+        Next
+        Return lcol_areas
+    End Function
+
+    Private Shared Sub putPrintAreas(ByVal vpobj_book As HSSFWorkbook, ByVal vpcol_areas As Dictionary(Of String, String))
+        For Each lobj_area As KeyValuePair(Of String, String) In vpcol_areas
+            Dim llng_index As Integer = vpobj_book.GetSheetIndex(lobj_area.Key)
+            If llng_index >= 0 Then vpobj_book.SetPrintArea(llng_index, lobj_area.Value)
+        Next
     End Sub
 
     ' One cell, or with no arguments every cell of the sheet.
