@@ -29,7 +29,7 @@ Public Class z0api
         ByVal hHandle As Integer, _
         ByVal dwMilliseconds As Integer) As Integer
 
-    Private Const INFINITE As Integer = &HFFFF       '&HFFFFFFFF
+    Private Const INFINITE As Integer = &HFFFFFFFF
     Private Const DETACHED_PROCESS As Integer = &H8
 
     Private Const STANDARD_RIGHTS_REQUIRED As Integer = &HF0000
@@ -362,6 +362,7 @@ L1:
                     End If
                     ret = p.ExitCode
                 End If
+                p.Dispose()
 
             Catch ex As Exception
                 Call lsetError(ex.Message & vbCrLf & ex.StackTrace)
@@ -551,8 +552,8 @@ L1:
 
         Do
             APIwaitObject = False
-            ' The wait result is not checked, so this returns True however the wait ends.
-            WaitForSingleObject(vplng_handle, INFINITE)
+            ' Only a signalled event (WAIT_OBJECT_0) counts as success.
+            If WaitForSingleObject(vplng_handle, INFINITE) <> 0 Then Exit Do
             APIwaitObject = True
             Exit Do
         Loop
@@ -592,11 +593,11 @@ L1:
 
         ' RegQueryValue reads the unnamed default value of the subkey under HKEY_LOCAL_MACHINE. On
         ' return lint_type holds the bytes written including the null, so ASCII "abc" gives 4 and
-        ' Left keeps 3 characters.
+        ' Left keeps 3 characters. A missing subkey or a value longer than the buffer gives "".
         ls_value = New String(" "c, 259)
         lint_type = Len(ls_value) + 1
         lint_ret = RegQueryValue(li_num, vpstr_subKey, ls_value, lint_type)
-        ls_ret = Left(ls_value, lint_type - 1)
+        ls_ret = IIf(lint_ret = 0, Left(ls_value, lint_type - 1), "")
 
 L0:
         On Error GoTo 0

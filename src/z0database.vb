@@ -220,6 +220,7 @@ ERR_INPUTSQLFILE:
             End If
         Catch ex As Exception
             lsetErrorException()
+            If Not lobjStreamReader Is Nothing Then lobjStreamReader.Close()
         End Try
 
         lgetScriptFromFile = lbln_ok
@@ -277,7 +278,8 @@ ERR_PUTLOG:
 
         ' エラー処理
 ON_ERROR:
-        lsetErrorException()
+        ' A failed call keeps its own message rather than the log's.
+        If vpbln_ok Then lsetErrorException()
         Resume ERR_PUTLOG
 
 EXIT_PUTLOG:
@@ -582,7 +584,8 @@ ERR_TRANROLLBACK:
     ' Function  : レコードセット移動
     Public Function moveNext(ByRef vpcls_rs As z0dbResultset) As Boolean
         On Error Resume Next
-        lvcls_ado.moveNext(CType(vpcls_rs.objRs, z0oleDbRecordSet))
+        moveNext = lvcls_ado.moveNext(CType(vpcls_rs.objRs, z0oleDbRecordSet))
+        If Not moveNext Then lsetError(lvcls_ado.getLastError)
         On Error GoTo 0
     End Function
 

@@ -39,7 +39,7 @@ Public Class z0file
         LVS_msg = "<z0file>" & vbCrLf & p_msg
     End Sub
     Private Sub lsetErrorLibApi(ByVal ps_proc As String)
-        LVS_msg = "<z0file>" & vbCrLf & "API[" & ps_proc & "] error(" & CStr(GetLastErrorAPI()) & ")"
+        LVS_msg = "<z0file>" & vbCrLf & "API[" & ps_proc & "] error(" & CStr(Err.LastDllError) & ")"
     End Sub
     Private Sub lsetErrorException()
         ' Err.GetException is only valid while an error is active, so this is called only from the

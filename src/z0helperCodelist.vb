@@ -172,8 +172,8 @@ Exit_function:
             ' Zero rows returns True with count 0 and rpcls_objects still erased.
             GoTo Normal_end
         End If
-        ' Sized from the count query before the rows are read. If more rows arrive by the second
-        ' query, the index runs past the end. Fewer rows leave trailing Nothing entries.
+        ' Sized from the count query before the rows are read. The array grows for rows added
+        ' by the second query, and the count becomes the number of rows read.
         ReDim rpcls_objects(rplng_count - 1)
 
         '-- データ取得
@@ -196,6 +196,7 @@ Exit_function:
             Do Until vpcls_db.isEOF(lclsResultset)
 
                 ' Each row gets a new Collection, so rows never share keys.
+                If ll_int_ctr_record > UBound(rpcls_objects) Then ReDim Preserve rpcls_objects(ll_int_ctr_record)
                 rpcls_objects(ll_int_ctr_record) = New Collection
                 For ll_int_ctr = 0 To llngColCount - 1
                     rpcls_objects(ll_int_ctr_record).Add(vpcls_db.getStringValue(lclsResultset, lstrColNames(ll_int_ctr)), LCase(lstrColNames(ll_int_ctr)))
@@ -206,6 +207,8 @@ Exit_function:
             Loop
         End If
         Call vpcls_db.closeResultset(lclsResultset)
+        rplng_count = ll_int_ctr_record
+        ReDim Preserve rpcls_objects(rplng_count - 1)
 
         '-- 終了
 Normal_end:

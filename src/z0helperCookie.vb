@@ -115,8 +115,7 @@ Exit_function:
 
         '-- データ設定
         If Not vpcls_db.isEOF(lclsResultset) Then
-            ' With no row, lvstr_value keeps its old content: the value from an earlier call on
-            ' this instance, or Nothing.
+            ' With no row, lvstr_value stays empty, as selectObject cleared it.
             lvstr_value = vpcls_db.getStringValue(lclsResultset, "FREE_VALUE")
         End If
         Call vpcls_db.closeResultset(lclsResultset)
@@ -285,6 +284,7 @@ Exit_function:
         lvstr_termid = vpstr_termid
         lvstr_procid = vpstr_procid
         lvstr_key = vpstr_key
+        lvstr_value = ""
 
         '-- データ取得
         If Not ldbSelect(vpcls_db) Then

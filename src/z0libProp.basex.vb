@@ -325,8 +325,10 @@ ERR:
 
                 '   [H]が最初に登場した[I]まで
                 lcint_ss = InStr(lcstr_line, "[")
+                ' A "[" after the "=" of a key line is part of its value, so "a=[1]" stays a key.
+                If InStr(lcstr_line, "=") > 0 And InStr(lcstr_line, "=") < lcint_ss Then lcint_ss = 0
                 ' With this flag a header counts only when "[" is its first character; without it,
-                ' any line with "[" before "]", such as "a=[1]", is taken as a header.
+                ' a line with "[" before "]" and no "=" before them is taken as a header.
                 If vpbln_sectionlimit = True Then
                     '   対応する[I]が無ければlcint_ss=0
                     If lcint_ss > 1 Then

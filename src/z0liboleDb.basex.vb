@@ -97,8 +97,10 @@ PROC_EXIT:
 
         '   例外エラー
 L1:
-        ' Records Err.Description and resumes at PROC_EXIT, so the function returns False.
+        ' Records Err.Description and resumes at PROC_EXIT, so the function returns False. The
+        ' unopened connection is dropped, so a later connect opens a new one.
         Call lsetErrorException()
+        vpobj_db = Nothing
         Resume PROC_EXIT
 
     End Function
@@ -175,7 +177,9 @@ PROC_EXIT:
 
         '   例外エラー
 L1:
+        ' No half-built recordset is handed back, so closeResultset has nothing to close.
         Call lsetErrorException()
+        rpobj_rs = Nothing
         Resume PROC_EXIT
 
     End Function
@@ -434,6 +438,8 @@ L1:
         On Error Resume Next
 
         vpobj_rs.blnEOF = Not vpobj_rs.clsRdr.Read
+        moveNext = (Err.Number = 0)
+        If Not moveNext Then Call lsetErrorException()
 
         On Error GoTo 0
 

@@ -47,6 +47,17 @@ Public Class DataTests
         Assert.False(lcls_db.execute("SELECT * FROM no_such_table"))
         Assert.Contains("no_such_table", lcls_db.getLastError())
         lcls_db.disconnect()
+
+        ' the layer beneath: a failed open leaves nothing for closeResultset to trip on
+        Dim lcls_ado As New z0oleDb
+        Dim lobj_conn As z0oleDbConnection = Nothing
+        Dim lobj_rs As z0oleDbRecordSet = Nothing
+        Dim lstr_connect As String = ""
+        Assert.True((New z0property).getString("config", "dbconnect", lstr_connect, "", True))
+        Assert.True(lcls_ado.connect(lobj_conn, lstr_connect))
+        Assert.False(lcls_ado.openResultset(lobj_conn, lobj_rs, "SELECT * FROM no_such_table"))
+        lcls_ado.closeResultset(lobj_rs)
+        lcls_ado.disconnect(lobj_conn)
     End Sub
 
     <Fact>
@@ -197,6 +208,7 @@ Public Class DataTests
                         Dim lcls_db As New z0database
                         Assert.False(lcls_db.connect())
                         Assert.Contains("password", lcls_db.getLastError())
+                        Assert.False(lcls_db.connect())
                     End Sub)
     End Sub
 

@@ -23,6 +23,11 @@ Public Class Win32Tests
         Dim lstr_values() As String = Nothing
         Assert.True(lcls_prop.getSectionStrings("sec", llng_count, lstr_keys, lstr_values, "written.ini"))
         Assert.Equal({"令和七年も宜しく"}, lstr_values.Take(llng_count))
+        ' a value in square brackets is no section header
+        Assert.True(lcls_prop.setString("sec", "list", "[1]", "written.ini"))
+        Assert.True(lcls_prop.setString("sec", "last", "2", "written.ini"))
+        Assert.True(lcls_prop.getSectionStrings("sec", llng_count, lstr_keys, lstr_values, "written.ini"))
+        Assert.Equal({"令和七年も宜しく", "[1]", "2"}, lstr_values.Take(llng_count))
 
         Assert.False(lcls_prop.getString("config", "nokey", lstr_value, "", True))
         Assert.Contains("nokey", lcls_prop.getLastError())
@@ -54,6 +59,7 @@ Public Class Win32Tests
         Dim llng_exit As Integer
         Assert.True(lcls_api.APIcreateProcess("/bin/sh", "-c ""exit 3""", True, llng_exit))
         Assert.Equal(3, llng_exit)
+        Assert.Equal("", lcls_api.APIgetLocalMacRegString("SOFTWARE\KSP\Missing"))
 
         Dim llng_handle As Integer
         Dim llng_other As Integer
@@ -64,12 +70,15 @@ Public Class Win32Tests
         Assert.True(lcls_api.APIwaitObject(llng_handle))
         Assert.True(lcls_api.APIcloseEvent(llng_other))
         Assert.True(lcls_api.APIcloseEvent(llng_handle))
-        ' gone with its last handle: created again, it starts unset and a wait blocks until set
+        Assert.False(lcls_api.APIwaitObject(llng_handle))
+        ' gone with its last handle: created again, it starts unset and a wait blocks until set,
+        ' however long that takes (here longer than 65535 ms)
         Assert.True(lcls_api.APIcreateEvent(llng_handle, "ksp-test-event"))
-        Dim lobj_wait As Task = Task.Run(Sub() Call (New z0api).APIwaitObject(llng_handle))
-        Assert.False(lobj_wait.Wait(300))
+        Dim lobj_wait As Task(Of Boolean) = Task.Run(Function() (New z0api).APIwaitObject(llng_handle))
+        Assert.False(lobj_wait.Wait(66000))
         Assert.True(lcls_api.APIactiveEvent(llng_handle))
         Assert.True(lobj_wait.Wait(5000))
+        Assert.True(lobj_wait.Result)
         Assert.True(lcls_api.APIcloseEvent(llng_handle))
     End Sub
 

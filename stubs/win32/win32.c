@@ -316,6 +316,8 @@ int CopyFileA(const char *from, const char *to, int fail_if_exists)
     free(dst);
     keep_for_copy_back(from);
     keep_for_copy_back(to);
+    if (!ok)
+        errno = last_error; /* the runtime keeps errno as the last DLL error */
     return ok;
 }
 
