@@ -25,14 +25,15 @@ Public Class z0MouseUtils
     Public Function pointerWait(ByRef rpcls_form As z0form) As Boolean
 
         ' The form is taken only when none is held, so pointerWait must be paired with
-        ' pointerNormal before another form is used.
+        ' pointerNormal before another form is used. The cursor is saved by the call that takes
+        ' the form, so a nested call keeps the cursor that pointerNormal puts back.
+        ' Cursor.Current is shared, so the saved and set cursor is the application-wide one, not
+        ' a per-form cursor.
         If lvobj_form Is Nothing Then
             lvobj_form = rpcls_form.thisObject
+            If Not lvobj_form Is Nothing Then lvlng_pointertype = lvobj_form.Cursor().Current
         End If
         If Not lvobj_form Is Nothing Then
-            ' Cursor.Current is shared, so the saved and set cursor is the application-wide one,
-            ' not a per-form cursor.
-            lvlng_pointertype = lvobj_form.Cursor().Current
             lvobj_form.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
         End If
 

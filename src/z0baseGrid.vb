@@ -598,6 +598,8 @@ hell:
 
    Private Sub z0baseGrid_EditingControlShowing(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewEditingControlShowingEventArgs) Handles MyBase.EditingControlShowing
       If TypeOf e.Control Is DataGridViewTextBoxEditingControl Then
+         ' The grid reuses its editing control, so the handler is attached once.
+         RemoveHandler EditingControl.TextChanged, AddressOf EditingControl_TextChanged
          AddHandler EditingControl.TextChanged, AddressOf EditingControl_TextChanged
       End If
    End Sub

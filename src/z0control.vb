@@ -241,8 +241,8 @@ Public Class z0control
 
                         ' Turns the last "#" into "0" so that a zero value still shows one
                         ' digit. Example: an integer length of 7 gives "#,###,###", which
-                        ' becomes "#,###,##0".
-                        strDispFormat = Left(strDispFormat, Len(strDispFormat) - 1) & "0"
+                        ' becomes "#,###,##0". No integer length gives "0".
+                        strDispFormat = Left(strDispFormat, Math.Max(Len(strDispFormat) - 1, 0)) & "0"
                         If lngFrcLen > 0 Then strDispFormat = strDispFormat & "." & StrDup(lngFrcLen, "0")
 
                         vpstr_value = VB6.Format(vpstr_value, strDispFormat)
@@ -558,14 +558,14 @@ FILTER_END:
         ' The parent class is told it is operating before the edit and action steps and told
         ' it has stopped after them.
         Call lsendOperating(True)
-        ' While the form is disabled, DoEvents dispatches clicks and keys that are already
-        ' queued, and a disabled form drops them. Input made while busy therefore does not
-        ' start a second action.
+        Call leditItems("Click")
+        Call ldoAction("Click")
+        ' While the form is disabled, DoEvents dispatches clicks and keys that were queued
+        ' during the work, and a disabled form drops them. Input made while busy therefore
+        ' does not start a second action.
         lvobj_parentform.Enabled = False
         Call Application.DoEvents()
         lvobj_parentform.Enabled = True
-        Call leditItems("Click")
-        Call ldoAction("Click")
         Call lsendOperating(False)
     End Sub
 
@@ -583,8 +583,9 @@ FILTER_END:
     End Sub
 
     Private Sub lvobj_maskbox_Enter(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles lvobj_maskbox.Enter
-        lvstr_prevalue = lvobj_maskbox.Text
         Call lgotFocus(lvobj_maskbox)
+        ' Taken after lgotFocus switches the box to entered characters only, as Leave reads it.
+        lvstr_prevalue = lvobj_maskbox.Text
     End Sub
 
     Private Sub lvobj_maskbox_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles lvobj_maskbox.KeyPress

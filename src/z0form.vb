@@ -1602,7 +1602,8 @@ ERR_trap:
 
     Public Sub addControl(ByVal oValue As Object)
         Dim I As Integer
-        I = UBound(lvcls_controls)
+        ' With no control registered yet, the new entry is the first.
+        I = If(lvcls_controls Is Nothing, -1, UBound(lvcls_controls))
         I = I + 1
         ReDim Preserve lvcls_controls(I)
         lvcls_controls(I) = New z0control

@@ -193,8 +193,19 @@ Public Class FormTests
         Dim lobj_form As TestForm = lopenForm()
         Dim lcls_api As New z0api
         runForm(lobj_form,
+                Sub()
+                    lobj_form.mskZip.Text = "1234567"
+                    lobj_form.mskZip.Focus()
+                End Sub,
                 Sub() lobj_form.txtAmount.Focus(),
-                Sub() lobj_form.txtAmount.Text = "1234567.5",
+                Sub()
+                    ' the masked box was left as it was
+                    Assert.False(lobj_form.gvcls_form.getChanged())
+                    lobj_form.txtAmount.Text = "1234567.5"
+                    ' a number field with no lengths
+                    Assert.True(lobj_form.gvcls_form.setPropString("txtCount", "1234"))
+                    Assert.Equal("1234", lobj_form.txtCount.Text)
+                End Sub,
                 Sub() lobj_form.txtCode.Focus(),
                 Sub()
                     Assert.Equal("1,234,567.50", lobj_form.txtAmount.Text)

@@ -6,7 +6,8 @@ Public Class TestForm
     Public gvcls_form As New z0form
     Public gvcol_actions As New List(Of String)
     Public txtYear, txtMonth, txtDay, txtDate, txtAmount, txtCode, txtName, txtEra, txtWaYear,
-           txtWaMonth, txtWaDay, txtAge, txtNow, txtMemo, txtTick, txtHour, txtMinute As TextBox
+           txtWaMonth, txtWaDay, txtAge, txtNow, txtMemo, txtTick, txtHour, txtMinute, txtCount As TextBox
+    Public mskZip As New MaskedTextBox With {.Name = "mskZip", .Mask = "000-0000", .Left = 420, .Top = 200}
     Public cboSlip As New ComboBox With {.Name = "cboSlip", .DropDownStyle = ComboBoxStyle.DropDownList}
     Public grdList As New z0baseGrid With {.Name = "grdList", .Top = 300, .Width = 400, .AllowUserToAddRows = False}
     Public chkFlag As New CheckBox With {.Name = "chkFlag"}
@@ -24,14 +25,14 @@ Public Class TestForm
         ClientSize = New Size(640, 480)
         Dim llng_top As Integer = 0
         For Each lstr_name As String In {"txtYear", "txtMonth", "txtDay", "txtDate", "txtAmount", "txtCode", "txtName", "txtEra",
-                                         "txtWaYear", "txtWaMonth", "txtWaDay", "txtAge", "txtNow", "txtMemo", "txtTick", "txtHour", "txtMinute"}
+                                         "txtWaYear", "txtWaMonth", "txtWaDay", "txtAge", "txtNow", "txtMemo", "txtTick", "txtHour", "txtMinute", "txtCount"}
             Dim lobj_text As New TextBox With {.Name = lstr_name, .Top = llng_top, .Multiline = (lstr_name = "txtMemo")}
             Me.GetType.GetField(lstr_name).SetValue(Me, lobj_text)
             llng_top += 16
         Next
         For Each lobj_control As Control In {txtYear, txtMonth, txtDay, txtDate, txtAmount, txtCode, txtName, txtEra, txtWaYear,
-                                             txtWaMonth, txtWaDay, txtAge, txtNow, txtMemo, txtTick, txtHour, txtMinute,
-                                             cboSlip, grdList, chkFlag, rdoFlag, btnSave, btnCalc, tabMain}
+                                             txtWaMonth, txtWaDay, txtAge, txtNow, txtMemo, txtTick, txtHour, txtMinute, txtCount,
+                                             mskZip, cboSlip, grdList, chkFlag, rdoFlag, btnSave, btnCalc, tabMain}
             Controls.Add(lobj_control)
         Next
         For Each lstr_name As String In {"code", "name", "amount"}
