@@ -714,10 +714,13 @@ Public Class z0repTool
         ' give -4, while Mod keeps the sign of param 0 and gives -1.
         lint_divisor = CInt(Val(getArgString(vpstr_params(0))))
         lint_reminder = CInt(Val(getArgString(vpstr_params(1))))
+        ' A zero in param 1 fails the command before either key is set.
+        If lint_reminder = 0 Then
+            Call lsetError("コマンド｢div｣の除数が0です。")
+            Exit Function
+        End If
         setValNumber(lstr_divisorkey, _
                      Int(lint_divisor / lint_reminder))
-        ' A zero in param 1 makes Mod raise DivideByZeroException, and nothing here catches it. By
-        ' then the quotient key has already been set.
         setValNumber(lstr_reminderkey, _
                      lint_divisor Mod lint_reminder)
         leditDiv = True

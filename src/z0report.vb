@@ -286,6 +286,17 @@ Err_Handler:
     End Function
 
     '----------------------------------------------------------------------------------------------------
+    '   Name:    lcmdCloseAll
+    '   Desc: Close what a failed run left open and end the application
+    '----------------------------------------------------------------------------------------------------
+    Private Sub lcmdCloseAll(ByRef rPudtRpt As z0repInfo)
+        If rPudtRpt.udtApp.objApp Is Nothing Then Exit Sub
+        If Not rPudtRpt.objDst Is Nothing Then lcmdCloseDst(rPudtRpt, 0)
+        If Not rPudtRpt.objSrc Is Nothing Then lcmdCloseSrc(rPudtRpt)
+        lcmdTermApp(rPudtRpt)
+    End Sub
+
+    '----------------------------------------------------------------------------------------------------
     '   Name:    lcmdCloseDst
     '   Desc: Copy page with new sheet
     '----------------------------------------------------------------------------------------------------
@@ -1003,7 +1014,7 @@ Err_Handler:
                 Call MclsStr.split_Renamed(strLine, MC_CMDDELIMITER, strParam)
                 '-
                 If Not ldispatchCmd(rPudtRpt, rPlngPageNo, strParam) Then
-                    Exit Function
+                    GoTo Exit_Function
                 End If
             Loop
 
@@ -1014,6 +1025,11 @@ Err_Handler:
 
 Exit_Function:
         On Error GoTo 0
+        ' A failed command leaves the command file open; it is closed here.
+        If rPudtRpt.intFileCmd <> 0 Then
+            FileClose(rPudtRpt.intFileCmd)
+            rPudtRpt.intFileCmd = 0
+        End If
         Exit Function
 
 Err_Handler:
@@ -1711,25 +1727,25 @@ Err_Handler:
             Dim i As Integer
 
             '- Start application of Excel
-            If Not lcmdInitApp(rPudtRpt) Then Exit Function
+            If Not lcmdInitApp(rPudtRpt) Then GoTo Exit_Function
 
             '- Open Source File
-            If Not lcmdOpenSrc(rPudtRpt) Then Exit Function
+            If Not lcmdOpenSrc(rPudtRpt) Then GoTo Exit_Function
 
             '- Dataset loop
             For i = 0 To rPudtRpt.lngDatCount - 1
                 ' create the dst file to prepare the command execution
                 ' and copy the template file for the output.
-                If Not lcmdInitDst(rPudtRpt, i) Then Exit Function
+                If Not lcmdInitDst(rPudtRpt, i) Then GoTo Exit_Function
 
                 ' This replays data set i's command file into the workbook prepared for it.
-                If Not lcommandLoop(rPudtRpt, i) Then Exit Function
+                If Not lcommandLoop(rPudtRpt, i) Then GoTo Exit_Function
 
                 '- save destination file
-                If Not lcmdSaveDst(rPudtRpt, i) Then Exit Function
+                If Not lcmdSaveDst(rPudtRpt, i) Then GoTo Exit_Function
 
                 '- print destination file
-                If Not lcmdPrintDst(rPudtRpt, i) Then Exit Function
+                If Not lcmdPrintDst(rPudtRpt, i) Then GoTo Exit_Function
 
                 ' Each workbook is closed before the next data set, so objDst is free for the next
                 ' NEWPAGE.
@@ -1744,6 +1760,7 @@ Err_Handler:
 
 Exit_Function:
         On Error GoTo 0
+        If Not doPrint Then lcmdCloseAll(rPudtRpt)
         Exit Function
 
 Err_Handler:
@@ -1759,28 +1776,28 @@ Err_Handler:
             Dim i As Integer
 
             '- Start application of Excel
-            If Not lcmdInitApp(rPudtRpt) Then Exit Function
+            If Not lcmdInitApp(rPudtRpt) Then GoTo Exit_Function
 
             '- Open Source File
-            If Not lcmdOpenSrc(rPudtRpt) Then Exit Function
+            If Not lcmdOpenSrc(rPudtRpt) Then GoTo Exit_Function
 
             ' Only index 0 is named, so every data set is saved into the one file numbered
             ' 00000001.
-            If Not lcmdInitDst(rPudtRpt, 0) Then Exit Function
+            If Not lcmdInitDst(rPudtRpt, 0) Then GoTo Exit_Function
 
             '- Dataset loop
             For i = 0 To rPudtRpt.lngDatCount - 1
                 ' create the dst file to prepare the command execution
                 ' and copy the template file for the output.
 
-                If Not lcommandLoop(rPudtRpt, i) Then Exit Function
+                If Not lcommandLoop(rPudtRpt, i) Then GoTo Exit_Function
             Next
 
                 '- save destination file
-                If Not lcmdSaveDst(rPudtRpt, 0) Then Exit Function
+                If Not lcmdSaveDst(rPudtRpt, 0) Then GoTo Exit_Function
 
                 '- print destination file
-                If Not lcmdPrintDst(rPudtRpt, 0) Then Exit Function
+                If Not lcmdPrintDst(rPudtRpt, 0) Then GoTo Exit_Function
 
                 lcmdCloseDst(rPudtRpt, 0)
             
@@ -1792,6 +1809,7 @@ Err_Handler:
 
 Exit_Function:
         On Error GoTo 0
+        If Not doPrintSet Then lcmdCloseAll(rPudtRpt)
         Exit Function
 
 Err_Handler:
@@ -1808,30 +1826,30 @@ Err_Handler:
 
             '- Normal report
             '- Start application of Excel
-            If Not lcmdInitApp(rPudtRpt) Then Exit Function
+            If Not lcmdInitApp(rPudtRpt) Then GoTo Exit_Function
 
             '- Open Source File
-            If Not lcmdOpenSrc(rPudtRpt) Then Exit Function
+            If Not lcmdOpenSrc(rPudtRpt) Then GoTo Exit_Function
 
             '- Create one report file for multi dataset
-            If Not lcmdInitDst(rPudtRpt, 0) Then Exit Function
+            If Not lcmdInitDst(rPudtRpt, 0) Then GoTo Exit_Function
 
             '- Dataset loop
             For i = 0 To rPudtRpt.lngDatCount - 1
                 ' create the dst file to prepare the command execution
                 ' and copy the template file for the output.
 
-                If Not lcommandLoop(rPudtRpt, i) Then Exit Function
+                If Not lcommandLoop(rPudtRpt, i) Then GoTo Exit_Function
             Next
 
                 '- save destination file
-                If Not lcmdSaveDst(rPudtRpt, 0) Then Exit Function
+                If Not lcmdSaveDst(rPudtRpt, 0) Then GoTo Exit_Function
 
             '- close file
             lcmdCloseSrc(rPudtRpt)
 
             '- visible mode
-            If Not lcmdShowApp(rPudtRpt) Then Exit Function
+            If Not lcmdShowApp(rPudtRpt) Then GoTo Exit_Function
 
             ' False is passed for vPblnQuit, where doPrint and doPrintSet use the default True.
             ' objDst is not closed here.
@@ -1841,6 +1859,7 @@ Err_Handler:
 
 Exit_Function:
         On Error GoTo 0
+        If Not doPreview Then lcmdCloseAll(rPudtRpt)
         Exit Function
 
 Err_Handler:

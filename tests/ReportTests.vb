@@ -106,9 +106,16 @@ Public Class ReportTests
         Assert.True(lcls_rep.putCmdSetValue(lcls_info, 1, 1, "x"))
         lcls_rep.closeDat(lcls_info)
         Dim lbln_result As Boolean = True
-        closeMessagesDuring(Sub() lbln_result = lcls_rep.doPrint(lcls_info))
-        Assert.False(lbln_result)
-        Assert.Contains("NOSHEET", gvcol_messages(0))
+        For Each lobj_run As Func(Of Boolean) In {Function() lcls_rep.doPrint(lcls_info), Function() lcls_rep.doPrintSet(lcls_info),
+                                                  Function() lcls_rep.doPreview(lcls_info)}
+            closeMessagesDuring(Sub() lbln_result = lobj_run())
+            Assert.False(lbln_result)
+            Assert.Contains("NOSHEET", gvcol_messages(0))
+            ' the workbooks are closed and the application ended
+            Assert.Null(lcls_info.objSrc)
+            Assert.Null(lcls_info.objDst)
+            Assert.Null(lcls_info.udtApp.objApp)
+        Next
     End Sub
 
     ' The program object that z0repTool calls back: the report id.
@@ -137,6 +144,9 @@ Public Class ReportTests
         Assert.Equal({"A|||", "|001|apple|100", "|002|orange|250", "||subtotal|350",
                       "B|||", "|003|melon|1,200", "||subtotal|1,200"}, lstr_lines)
         Assert.True(lobj_sheet.IsRowBroken(3))
+        ' a zero divisor fails the script instead of raising
+        Assert.False(lcls_tool.doPrint(New ReportProgram, "DivZero"))
+        Assert.Contains("div", lcls_tool.getLastError())
     End Sub
 
 End Class
