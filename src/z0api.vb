@@ -597,7 +597,7 @@ L1:
         ls_value = New String(" "c, 259)
         lint_type = Len(ls_value) + 1
         lint_ret = RegQueryValue(li_num, vpstr_subKey, ls_value, lint_type)
-        ls_ret = IIf(lint_ret = 0, Left(ls_value, lint_type - 1), "")
+        ls_ret = If(lint_ret = 0, Left(ls_value, lint_type - 1), "")
 
 L0:
         On Error GoTo 0
