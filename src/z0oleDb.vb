@@ -134,7 +134,7 @@ L1:
 
         rpobj_rs = New z0oleDbRecordSet
 
-        Dim clsDs As NpgsqlDataAdapter
+        Dim clsDa As NpgsqlDataAdapter
         Dim clsCm As NpgsqlCommand
 
         clsCm = New NpgsqlCommand()
@@ -149,16 +149,16 @@ L1:
         End If
         ' Execute的な
 
-        clsDs = New NpgsqlDataAdapter(clsCm)
+        clsDa = New NpgsqlDataAdapter(clsCm)
 
         rpobj_rs.clsTbl = New DataTable()
 
-        clsDs.Fill(rpobj_rs.clsTbl)
+        clsDa.Fill(rpobj_rs.clsTbl)
 
         rpobj_rs.clsRdr = rpobj_rs.clsTbl.CreateDataReader
 
-        clsDs.Dispose()
-        clsDs = Nothing
+        clsDa.Dispose()
+        clsDa = Nothing
 
         clsCm.Dispose()
         clsCm = Nothing
@@ -204,7 +204,6 @@ L1:
         On Error GoTo L1
 
 
-        Dim llng_cnt As Long
         Dim clsCm As NpgsqlCommand
 
         clsCm = New NpgsqlCommand()
@@ -216,7 +215,7 @@ L1:
             clsCm.CommandTimeout = LVL_timeout
         End If
         ' The affected-row count is not returned.
-        llng_cnt = clsCm.ExecuteNonQuery()
+        clsCm.ExecuteNonQuery()
 
         clsCm.Dispose()
         clsCm = Nothing
@@ -328,18 +327,18 @@ L1:
 
         On Error Resume Next
 
-        Dim cover As Object
+        Dim lobj_value As Object
 
-        ' Errors are ignored: for an unknown field cover stays Nothing and that is returned;
+        ' Errors are ignored: for an unknown field lobj_value stays Nothing and that is returned;
         ' DBNull returns an empty string.
-        cover = vpobj_rs.clsRdr.Item(vpstr_field)
+        lobj_value = vpobj_rs.clsRdr.Item(vpstr_field)
 
         '   was DBNull
         '   intilial value was "Nothing"
         '   and "Nothing" NOT EQUAL "DBNULL"
-        If IsDBNull(cover) = False Then
+        If IsDBNull(lobj_value) = False Then
 
-            getStringValue = cover
+            getStringValue = lobj_value
 
         End If
 
@@ -354,17 +353,17 @@ L1:
                                 ByVal vpstr_field As String) As Integer
         On Error Resume Next
 
-        Dim cover As Object
+        Dim lobj_value As Object
 
         ' An unknown field, DBNull or a value outside the Integer range returns 0.
-        cover = vpobj_rs.clsRdr.Item(vpstr_field)
+        lobj_value = vpobj_rs.clsRdr.Item(vpstr_field)
 
         '   was DBNull
         '   intilial value was "Nothing"
         '   and "Nothing" NOT EQUAL "DBNULL"
-        If IsDBNull(cover) = False Then
+        If IsDBNull(lobj_value) = False Then
 
-            getLongValue = cover
+            getLongValue = lobj_value
 
         End If
 
@@ -379,17 +378,17 @@ L1:
                                 ByVal vpstr_field As String) As Double
         On Error Resume Next
 
-        Dim cover As Object
+        Dim lobj_value As Object
 
         ' An unknown field or DBNull returns 0.
-        cover = vpobj_rs.clsRdr.Item(vpstr_field)
+        lobj_value = vpobj_rs.clsRdr.Item(vpstr_field)
 
         '   was DBNull
         '   intilial value was "Nothing"
         '   and "Nothing" NOT EQUAL "DBNULL"
-        If IsDBNull(cover) = False Then
+        If IsDBNull(lobj_value) = False Then
 
-            getDoubleValue = cover
+            getDoubleValue = lobj_value
 
         End If
 
@@ -405,17 +404,17 @@ L1:
 
         On Error Resume Next
 
-        Dim cover As Object
+        Dim lobj_value As Object
 
         ' An unknown field or DBNull returns Nothing.
-        cover = vpobj_rs.clsRdr.Item(vpstr_field)
+        lobj_value = vpobj_rs.clsRdr.Item(vpstr_field)
 
         '   was DBNull
         '   intilial value was "Nothing"
         '   and "Nothing" NOT EQUAL "DBNULL"
-        If IsDBNull(cover) = False Then
+        If IsDBNull(lobj_value) = False Then
 
-            getByteaValue = cover
+            getByteaValue = lobj_value
 
         End If
 
