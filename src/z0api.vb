@@ -34,9 +34,9 @@ Public Class z0api
 
     Private Const STANDARD_RIGHTS_REQUIRED As Integer = &HF0000
     Private Const SYNCHRONIZE As Integer = &H100000
-    Private Const EVENT_ALL_ACCESS As Single = 2031619.0#
+    Private Const EVENT_ALL_ACCESS As Integer = STANDARD_RIGHTS_REQUIRED Or SYNCHRONIZE Or &H3
 
-    Private Declare Function createProcess Lib "kernel32" Alias "CreateProcessA" (ByVal lpApplicationName As String, ByVal lpCommandLine As String, ByVal lpProcessAttributes As Integer, ByVal lpThreadAttributes As Integer, ByVal bInheritHandles As Integer, ByVal dwCreationFlags As Integer, ByVal lpEnvironment As Integer, ByVal lpCurrentDriectory As String, ByRef lpStartupInfo As STARTUPINFO, ByRef lpProcessInformation As PROCESS_INFORMATION) As Integer
+    Private Declare Function createProcess Lib "kernel32" Alias "CreateProcessA" (ByVal lpApplicationName As String, ByVal lpCommandLine As String, ByVal lpProcessAttributes As Integer, ByVal lpThreadAttributes As Integer, ByVal bInheritHandles As Integer, ByVal dwCreationFlags As Integer, ByVal lpEnvironment As Integer, ByVal lpCurrentDirectory As String, ByRef lpStartupInfo As STARTUPINFO, ByRef lpProcessInformation As PROCESS_INFORMATION) As Integer
     Private Declare Function GetExitCodeProcess Lib "kernel32" (ByVal hProcess As Integer, ByRef lpExitCode As Integer) As Integer
     Private Declare Function getCurrentDirectory Lib "kernel32" Alias "GetCurrentDirectoryA" (ByVal nBufferLength As Integer, ByVal lpBuffer As String) As Integer
     Private Declare Function getWindowsDirectory Lib "kernel32" Alias "GetWindowsDirectoryA" (ByVal lpBuffer As String, ByVal nSize As Integer) As Integer
@@ -426,7 +426,6 @@ L1:
     '   out rPlngHandle:ｲﾍﾞﾝﾄのﾊﾝﾄﾞﾙ
     '
     Public Function APIcreateEvent(ByRef rplng_handle As Integer, ByVal vpstr_event As String) As Boolean
-        Dim lbln_bInheritHandle As Integer
         Dim lbln_bManualReset As Integer
         Dim lbln_bInitialState As Integer
 
@@ -437,7 +436,6 @@ L1:
             ' These Integers hold VB Booleans: True is -1, which Win32 reads as nonzero. The event
             ' is manual-reset and starts unsignalled, so once set it stays set for every waiter
             ' until reset.
-            lbln_bInheritHandle = False
             lbln_bManualReset = True
             lbln_bInitialState = False
 
@@ -580,24 +578,21 @@ L1:
     '-----------------------------------------
     Public Function APIgetLocalMacRegString(ByVal vpstr_subKey As String) As String
 
-        Dim lint_type As Integer
+        Dim lint_len As Integer
         Dim lint_ret As Integer
-        Dim li_num As Integer
         Dim ls_value As String
         Dim ls_ret As String
 
         ' Runtime errors are swallowed; the function then returns whatever ls_ret held, Nothing if
         ' it was never set.
         On Error GoTo L1
-        li_num = HKEY_LOCAL_MACHINE
-
         ' RegQueryValue reads the unnamed default value of the subkey under HKEY_LOCAL_MACHINE. On
-        ' return lint_type holds the bytes written including the null, so ASCII "abc" gives 4 and
+        ' return lint_len holds the bytes written including the null, so ASCII "abc" gives 4 and
         ' Left keeps 3 characters. A missing subkey or a value longer than the buffer gives "".
         ls_value = New String(" "c, 259)
-        lint_type = Len(ls_value) + 1
-        lint_ret = RegQueryValue(li_num, vpstr_subKey, ls_value, lint_type)
-        ls_ret = If(lint_ret = 0, Left(ls_value, lint_type - 1), "")
+        lint_len = Len(ls_value) + 1
+        lint_ret = RegQueryValue(HKEY_LOCAL_MACHINE, vpstr_subKey, ls_value, lint_len)
+        ls_ret = If(lint_ret = 0, Left(ls_value, lint_len - 1), "")
 
 L0:
         On Error GoTo 0
