@@ -20,7 +20,7 @@ Public Class z0database
     Private lvstr_logfilename As String         ' ログファイル名
     Private lvstr_scriptdir As String           ' スクリプトディレクトリパス
 
-    Private lvcls_ado As New z0oleDb
+    Private lvcls_oledb As New z0oleDb
     Private lvcls_str As New z0string                 ' 文字列操作クラスオブジェクト
     Private lvcls_prop As New z0property            ' プロパティオブジェクト
 
@@ -80,7 +80,7 @@ Public Class z0database
             End If
 
             '***** 拡張子の補完
-            lstr_pmtmp = IIf(InStr(LCase(lstr_pmtmp), LCase(".sql")) <> 0, lstr_pmtmp, lstr_pmtmp & ".sql")
+            lstr_pmtmp = IIf(InStr(LCase(lstr_pmtmp), ".sql") <> 0, lstr_pmtmp, lstr_pmtmp & ".sql")
 
             '***** パラメータ分割
             If Right(vPstrParam, 1) = Chr(&H8) Then
@@ -239,10 +239,8 @@ ERR_INPUTSQLFILE:
         Catch ex As Exception
         End Try
 
-        Dim en As System.Text.Encoding = _
-            System.Text.Encoding.GetEncoding("shift_jis")
         System.IO.File.AppendAllText(strFilename, _
-            strLine & vbCrLf, en)
+            strLine & vbCrLf, System.Text.Encoding.GetEncoding("shift_jis"))
 
     End Sub
 
@@ -326,8 +324,8 @@ EXIT_PUTLOG:
         lint_timeout = Val(lstr_val)
 
         '***** DB接続
-        If Not lvcls_ado.connect(lvobj_db, lvstr_connect, lint_timeout) Then
-            lsetError(lvcls_ado.getLastError)
+        If Not lvcls_oledb.connect(lvobj_db, lvstr_connect, lint_timeout) Then
+            lsetError(lvcls_oledb.getLastError)
             GoTo ERR_CONNECT
         End If
         lbln_conned = True
@@ -338,7 +336,7 @@ ERR_CONNECT:
         If Not lbln_ok Then
             '***** DB切断
             If lbln_conned Then
-                lvcls_ado.disconnect(lvobj_db)
+                lvcls_oledb.disconnect(lvobj_db)
                 lbln_conned = False
             End If
         End If
@@ -352,7 +350,7 @@ ERR_CONNECT:
     '-------------------------------------------------------------------------------
     ' Function  : DB切断
     Public Sub disconnect()
-        lvcls_ado.disconnect(lvobj_db)
+        lvcls_oledb.disconnect(lvobj_db)
     End Sub
 
     '-------------------------------------------------------------------------------
@@ -363,8 +361,8 @@ ERR_CONNECT:
         Dim lcls_rs As z0oleDbRecordSet = Nothing
 
         openResultset = False
-        If Not lvcls_ado.openResultset(lvobj_db, lcls_rs, p_sql) Then
-            lsetError(lvcls_ado.getLastError)
+        If Not lvcls_oledb.openResultset(lvobj_db, lcls_rs, p_sql) Then
+            lsetError(lvcls_oledb.getLastError)
             GoTo ERR_OPENRS
         End If
         vpcls_rs.objRs = lcls_rs
@@ -399,7 +397,7 @@ ERR_OPENRS:
     '-------------------------------------------------------------------------------
     ' Function  : レコードセットクローズ
     Public Sub closeResultset(ByRef vpcls_rs As z0dbResultset)
-        lvcls_ado.closeResultset(CType(vpcls_rs.objRs, z0oleDbRecordSet))
+        lvcls_oledb.closeResultset(CType(vpcls_rs.objRs, z0oleDbRecordSet))
         vpcls_rs.objRs = Nothing
     End Sub
 
@@ -407,9 +405,9 @@ ERR_OPENRS:
     ' Function  : execute実行
     Public Function execute(ByVal p_sql As String) As Boolean
         execute = False
-        If Not lvcls_ado.execute(lvobj_db, p_sql) Then
+        If Not lvcls_oledb.execute(lvobj_db, p_sql) Then
 
-            lsetError(lvcls_ado.getLastError)
+            lsetError(lvcls_oledb.getLastError)
             GoTo ERR_EXEC
         End If
 
@@ -488,9 +486,9 @@ ERR_EXEC:
         tranBegin = False
 
         '***** トランザクション開始
-        If Not lvcls_ado.tranBegin(lvobj_db) Then
+        If Not lvcls_oledb.tranBegin(lvobj_db) Then
 
-            lsetError(lvcls_ado.getLastError)
+            lsetError(lvcls_oledb.getLastError)
             GoTo ERR_TRANBEGIN
         End If
 
@@ -504,9 +502,9 @@ ERR_TRANBEGIN:
         tranCommit = False
 
         '***** トランザクションコミット
-        If Not lvcls_ado.tranCommit(lvobj_db) Then
+        If Not lvcls_oledb.tranCommit(lvobj_db) Then
 
-            lsetError(lvcls_ado.getLastError)
+            lsetError(lvcls_oledb.getLastError)
             GoTo ERR_TRANCOMMIT
         End If
 
@@ -520,9 +518,9 @@ ERR_TRANCOMMIT:
         tranRollback = False
 
         '***** トランザクションロールバック
-        If Not lvcls_ado.tranRollback(lvobj_db) Then
+        If Not lvcls_oledb.tranRollback(lvobj_db) Then
 
-            lsetError(lvcls_ado.getLastError)
+            lsetError(lvcls_oledb.getLastError)
             GoTo ERR_TRANROLLBACK
         End If
 
@@ -533,34 +531,34 @@ ERR_TRANROLLBACK:
     '-------------------------------------------------------------------------------
     ' Function  : カラム数取得
     Public Function getColCount(ByRef vpcls_rs As z0dbResultset) As Integer
-        Return lvcls_ado.getColCount(CType(vpcls_rs.objRs, z0oleDbRecordSet))
+        Return lvcls_oledb.getColCount(CType(vpcls_rs.objRs, z0oleDbRecordSet))
     End Function
 
     '-------------------------------------------------------------------------------
     ' Function  : カラム名取得
     Public Function getColName(ByRef vpcls_rs As z0dbResultset, _
                                ByVal vplng_no As Integer) As String
-        Return lvcls_ado.getColName(CType(vpcls_rs.objRs, z0oleDbRecordSet), vplng_no)
+        Return lvcls_oledb.getColName(CType(vpcls_rs.objRs, z0oleDbRecordSet), vplng_no)
     End Function
 
     '-------------------------------------------------------------------------------
     ' Function  : 項目取得
     Public Function getStringValue(ByRef vpcls_rs As z0dbResultset, _
                                     ByVal vpstr_field As String) As String
-        Return Replace(lvcls_ado.getStringValue(CType(vpcls_rs.objRs, z0oleDbRecordSet), vpstr_field), _
+        Return Replace(lvcls_oledb.getStringValue(CType(vpcls_rs.objRs, z0oleDbRecordSet), vpstr_field), _
                             "〜", "～")
     End Function
     Public Function getLongValue(ByRef vpcls_rs As z0dbResultset, _
                                     ByVal vpstr_field As String) As Integer
-        Return lvcls_ado.getLongValue(CType(vpcls_rs.objRs, z0oleDbRecordSet), vpstr_field)
+        Return lvcls_oledb.getLongValue(CType(vpcls_rs.objRs, z0oleDbRecordSet), vpstr_field)
     End Function
     Public Function getDoubleValue(ByRef vpcls_rs As z0dbResultset, _
                                     ByVal vpstr_field As String) As Double
-        Return lvcls_ado.getDoubleValue(CType(vpcls_rs.objRs, z0oleDbRecordSet), vpstr_field)
+        Return lvcls_oledb.getDoubleValue(CType(vpcls_rs.objRs, z0oleDbRecordSet), vpstr_field)
     End Function
     Public Function getByteaValue(ByRef vpcls_rs As z0dbResultset, _
                                     ByVal vpstr_field As String) As Byte()
-        Return lvcls_ado.getByteaValue(CType(vpcls_rs.objRs, z0oleDbRecordSet), vpstr_field)
+        Return lvcls_oledb.getByteaValue(CType(vpcls_rs.objRs, z0oleDbRecordSet), vpstr_field)
     End Function
 
     '-------------------------------------------------------------------------------
@@ -577,15 +575,15 @@ ERR_TRANROLLBACK:
     '-------------------------------------------------------------------------------
     ' Function  : 終端検知
     Public Function isEOF(ByRef vpcls_rs As z0dbResultset) As Boolean
-        Return lvcls_ado.isEOF(CType(vpcls_rs.objRs, z0oleDbRecordSet))
+        Return lvcls_oledb.isEOF(CType(vpcls_rs.objRs, z0oleDbRecordSet))
     End Function
 
     '-------------------------------------------------------------------------------
     ' Function  : レコードセット移動
     Public Function moveNext(ByRef vpcls_rs As z0dbResultset) As Boolean
         On Error Resume Next
-        moveNext = lvcls_ado.moveNext(CType(vpcls_rs.objRs, z0oleDbRecordSet))
-        If Not moveNext Then lsetError(lvcls_ado.getLastError)
+        moveNext = lvcls_oledb.moveNext(CType(vpcls_rs.objRs, z0oleDbRecordSet))
+        If Not moveNext Then lsetError(lvcls_oledb.getLastError)
         On Error GoTo 0
     End Function
 
