@@ -136,24 +136,24 @@ ON_ERROR:
 
     '-------------------------------------------------------------------------------
     ' Function  : 西暦を和暦に変換
-    Public Function Seireki8toWareki(ByVal vpstr_wareki1 As String) As String
+    Public Function Seireki8toWareki(ByVal vpstr_seireki1 As String) As String
 
-        Dim lstr_seierki1 As String
+        Dim lstr_seireki1 As String
 
         Seireki8toWareki = ""
 
-        If vpstr_wareki1 <> "" Then
+        If vpstr_seireki1 <> "" Then
 
-            If Len(vpstr_wareki1) = 8 Then
-                lstr_seierki1 = vpstr_wareki1.Substring(0, 4) & "/" & _
-                        vpstr_wareki1.Substring(4, 2) & "/" & vpstr_wareki1.Substring(6, 2)
+            If Len(vpstr_seireki1) = 8 Then
+                lstr_seireki1 = vpstr_seireki1.Substring(0, 4) & "/" & _
+                        vpstr_seireki1.Substring(4, 2) & "/" & vpstr_seireki1.Substring(6, 2)
             Else
-                If Len(vpstr_wareki1) = 10 Then
-                    lstr_seierki1 = vpstr_wareki1
+                If Len(vpstr_seireki1) = 10 Then
+                    lstr_seireki1 = vpstr_seireki1
                 End If
             End If
 
-            Seireki8toWareki = VB6.Format(CDate(lstr_seierki1), "gee.MM.dd")
+            Seireki8toWareki = VB6.Format(CDate(lstr_seireki1), "gee.MM.dd")
 
         End If
 
@@ -163,12 +163,11 @@ ON_ERROR:
     ' Function  : 和暦を西暦に変換
     Public Function WarekitoSeireki8(ByVal vpstr_wareki1 As String) As String
 
-        Dim lstr_err_description As String
-        Dim lstr_ret_seierki1 As String
-        Dim lstr_wareki_gengo As String
+        Dim lstr_ret_seireki1 As String
+        Dim lstr_seireki_year As String
         Dim lchar_gengo As String
 
-        Dim lint_wareki_year As Integer = 0
+        Dim lint_gengo_baseyear As Integer = 0
 
 
         WarekitoSeireki8 = ""
@@ -177,19 +176,19 @@ ON_ERROR:
             lchar_gengo = vpstr_wareki1.Substring(0, 1)
             Select Case lchar_gengo
                 Case "R"
-                    lint_wareki_year = 2018
+                    lint_gengo_baseyear = 2018
                 Case "H"
-                    lint_wareki_year = 1988
+                    lint_gengo_baseyear = 1988
                 Case "S"
-                    lint_wareki_year = 1925
+                    lint_gengo_baseyear = 1925
                 Case "T"
-                    lint_wareki_year = 1911
+                    lint_gengo_baseyear = 1911
                 Case "M"
-                    lint_wareki_year = 1867
+                    lint_gengo_baseyear = 1867
             End Select
-            lstr_wareki_gengo = lint_wareki_year + CInt(vpstr_wareki1.Substring(1, 2))
-            lstr_ret_seierki1 = lstr_wareki_gengo & vpstr_wareki1.Substring(4, 2) & vpstr_wareki1.Substring(7, 2)
-            WarekitoSeireki8 = lstr_ret_seierki1
+            lstr_seireki_year = lint_gengo_baseyear + CInt(vpstr_wareki1.Substring(1, 2))
+            lstr_ret_seireki1 = lstr_seireki_year & vpstr_wareki1.Substring(4, 2) & vpstr_wareki1.Substring(7, 2)
+            WarekitoSeireki8 = lstr_ret_seireki1
         End If
 
     End Function
