@@ -25,10 +25,7 @@ Class z0helperCodelist
     Private lvstr_tablename As String
     Private lvstr_cond As String
     Private lvstr_sorts As String
-    ''' <summary>
-    ''' Held as a String. The For loops convert it to a number implicitly.
-    ''' </summary>
-    Private lvlng_paramcount As String
+    Private lvlng_paramcount As Integer
     ''' <summary>
     ''' Only resized when the count is above 0. With a count of 0 the array from an earlier call
     ''' stays but is not read.
@@ -67,10 +64,9 @@ Class z0helperCodelist
 
         '-- 変数定義
         Dim lclsResultset As z0dbResultset
-        Dim llngret As Integer
         Dim llngColCount As Integer
         Dim lstrColNames() As String
-        Dim ll_int_ctr, ll_int_ctr_last As Integer
+        Dim ll_int_ctr As Integer
         Dim lstrParam As String
 
         '-- 変数クリア ---------------------------------------------------
@@ -129,10 +125,9 @@ Exit_function:
 
         '-- 変数定義
         Dim lclsResultset As z0dbResultset
-        Dim llngret As Integer
         Dim llngColCount As Integer
         Dim lstrColNames() As String
-        Dim ll_int_ctr_record, ll_int_ctr, ll_int_ctr_last As Integer
+        Dim ll_int_ctr_record, ll_int_ctr As Integer
         Dim lstrParam As String
 
         '-- 変数クリア ---------------------------------------------------

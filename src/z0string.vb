@@ -148,7 +148,7 @@ Public Class z0string
     ' 機能       数字キーまたはBackSpaceか
     '-------------------------------------------------------------------------------
     Public Function isKeyNumeric(ByVal vpint_keyascii As Short) As Boolean
-        isKeyNumeric = (vpint_keyascii >= Asc("0") And vpint_keyascii <= Asc("9")) Or vpint_keyascii = 8
+        isKeyNumeric = (vpint_keyascii >= Asc("0") And vpint_keyascii <= Asc("9")) Or vpint_keyascii = Keys.Back
     End Function
 
 End Class
