@@ -477,7 +477,7 @@ Exit_Function:
 		' Enter is turned into Tab, so it moves focus to the next control. Multiline TextBoxes
 		' keep Enter for new lines, and z0baseGrid keeps it for its own handling. RichTextBox and
 		' MaskedTextBox are not TextBox, so they get Tab.
-		If (KeyAscii = 13) Then
+		If (KeyAscii = Keys.Return) Then
 			If Not (lvobj_form Is Nothing) Then
 				If Not (lvobj_form.ActiveControl Is Nothing) Then
 					If Me.lcheckMultilineText(lvobj_form.ActiveControl) Then
@@ -487,8 +487,8 @@ Exit_Function:
 					Else
 						' The Tab key is posted as a key-down and key-up pair, so it is handled
 						' after this handler returns and after the Enter key is suppressed.
-						lng_postret = lvcls_api.APIpostMessage(lvobj_form.Handle.ToInt32, &H100, Keys.Tab, 0)
-						lng_postret = lvcls_api.APIpostMessage(lvobj_form.Handle.ToInt32, &H101, Keys.Tab, 0)
+						lng_postret = lvcls_api.APIpostMessage(lvobj_form.Handle.ToInt32, LC_WM_KEYDOWN, Keys.Tab, 0)
+						lng_postret = lvcls_api.APIpostMessage(lvobj_form.Handle.ToInt32, LC_WM_KEYUP, Keys.Tab, 0)
 						KeyAscii = 0
 					End If
 				End If
@@ -766,7 +766,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setBoolean((vpbln_value))
+		lobj_control.setBoolean(vpbln_value)
 		setPropBoolean = True
 		
 Exit_Function: 
@@ -785,7 +785,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setEnabled((vpbln_value))
+		lobj_control.setEnabled(vpbln_value)
 		setPropEnabled = True
 		
 Exit_Function: 
@@ -804,7 +804,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.loadCombo((vplng_count), vpcol_objects, (vpstr_code), (vpstr_name), vpbln_dispcode)
+		lobj_control.loadCombo(vplng_count, vpcol_objects, vpstr_code, vpstr_name, vpbln_dispcode)
 		loadPropCombo = True
 		
 Exit_Function: 
@@ -924,7 +924,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lstr_ret = lobj_control.getListString((vplng_row), (vpstr_colfield))
+		lstr_ret = lobj_control.getListString(vplng_row, vpstr_colfield)
 		
 Exit_Function: 
 		getListPropString = lstr_ret
@@ -944,7 +944,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		llng_ret = lobj_control.getListLong((vplng_row), (vpstr_colfield))
+		llng_ret = lobj_control.getListLong(vplng_row, vpstr_colfield)
 		
 Exit_Function: 
 		getListPropLong = llng_ret
@@ -964,7 +964,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		ldbl_ret = lobj_control.getListDouble((vplng_row), (vpstr_colfield))
+		ldbl_ret = lobj_control.getListDouble(vplng_row, vpstr_colfield)
 		
 Exit_Function: 
 		getListPropDouble = ldbl_ret
@@ -984,7 +984,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		llng_ret = lobj_control.getListComboCount((vplng_row), (vpstr_colfield))
+		llng_ret = lobj_control.getListComboCount(vplng_row, vpstr_colfield)
 		
 Exit_Function: 
 		getListPropComboCount = llng_ret
@@ -1004,7 +1004,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lvstr_items = lobj_control.getListComboItems((vplng_row), (vpstr_colfield))
+		lvstr_items = lobj_control.getListComboItems(vplng_row, vpstr_colfield)
 		
 Exit_Function: 
 		getListPropComboItems = lvstr_items
@@ -1023,7 +1023,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setListCount((vplng_value))
+		lobj_control.setListCount(vplng_value)
 		setListPropCount = True
 		
 Exit_Function: 
@@ -1042,7 +1042,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setListString((vplng_row), (vpstr_colfield), vpstr_value)
+		lobj_control.setListString(vplng_row, vpstr_colfield, vpstr_value)
 		setListPropString = True
 		
 Exit_Function: 
@@ -1061,7 +1061,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setListLong((vplng_row), (vpstr_colfield), (vplng_value))
+		lobj_control.setListLong(vplng_row, vpstr_colfield, vplng_value)
 		setListPropLong = True
 		
 Exit_Function: 
@@ -1080,7 +1080,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setListDouble((vplng_row), (vpstr_colfield), CDbl(vpdbl_value))
+		lobj_control.setListDouble(vplng_row, vpstr_colfield, vpdbl_value)
 		setListPropDouble = True
 		
 Exit_Function: 
@@ -1099,7 +1099,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setListRowBackColor((vplng_row), (vpstr_color))
+		lobj_control.setListRowBackColor(vplng_row, vpstr_color)
 		setListPropBackColor = True
 		
 Exit_Function: 
@@ -1118,7 +1118,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setListBackColor((vplng_row), (vpstr_colfield), (vpstr_color))
+		lobj_control.setListBackColor(vplng_row, vpstr_colfield, vpstr_color)
 		setListPropItemBackColor = True
 		
 Exit_Function: 
@@ -1137,7 +1137,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setListRefresh((vpbln_value))
+		lobj_control.setListRefresh(vpbln_value)
 		setListPropRefresh = True
 		
 Exit_Function: 
@@ -1156,7 +1156,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.deleteListLine((vplng_row))
+		lobj_control.deleteListLine(vplng_row)
 		delListPropLine = True
 		
 Exit_Function: 
@@ -1175,7 +1175,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setListActivate((vplng_row), (vpstr_colfield))
+		lobj_control.setListActivate(vplng_row, vpstr_colfield)
 		setListPropActivate = True
 		
 Exit_Function: 
@@ -1194,7 +1194,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setListColVisible((vpstr_colfield), (vpbln_visible))
+		lobj_control.setListColVisible(vpstr_colfield, vpbln_visible)
 		setListPropColVisible = True
 		
 Exit_Function: 
@@ -1213,7 +1213,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setListEnabled((vplng_row), (vpstr_colfield), vplng_rowsize, vplng_colsize, (vpbln_value))
+		lobj_control.setListEnabled(vplng_row, vpstr_colfield, vplng_rowsize, vplng_colsize, vpbln_value)
 		setListPropEnabled = True
 		
 Exit_Function: 
@@ -1232,7 +1232,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setListRowVisible((vplng_row), (vpbln_visible))
+		lobj_control.setListRowVisible(vplng_row, vpbln_visible)
 		setListPropRowVisible = True
 		
 Exit_Function: 
@@ -1251,7 +1251,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setListRowEnabled((vplng_row), (vpbln_enabled))
+		lobj_control.setListRowEnabled(vplng_row, vpbln_enabled)
 		setListPropRowEnabled = True
 		
 Exit_Function: 
@@ -1270,7 +1270,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setListRowHeader((vplng_row), vpstr_value)
+		lobj_control.setListRowHeader(vplng_row, vpstr_value)
 		setListPropRowHeader = True
 		
 Exit_Function: 
@@ -1331,7 +1331,7 @@ ERR_trap:
 		
 		
 		lobj_control = getControls(vpstr_Field)
-		Call lobj_control.setListComboClear((vplng_row), (vpstr_colfield))
+		Call lobj_control.setListComboClear(vplng_row, vpstr_colfield)
 		setListPropComboClear = True
 		
 		
@@ -1351,7 +1351,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		Call lobj_control.setListComboAdd((vplng_row), (vpstr_colfield), vpobj_value)
+		Call lobj_control.setListComboAdd(vplng_row, vpstr_colfield, vpobj_value)
 		setListPropComboAdd = True
 		
 Exit_Function: 
@@ -1370,7 +1370,7 @@ ERR_trap:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setListComboDel((vplng_row), (vpstr_colfield), (vpint_index))
+		lobj_control.setListComboDel(vplng_row, vpstr_colfield, vpint_index)
 		setListPropComboDel = True
 		
 Exit_Function: 
@@ -1463,7 +1463,7 @@ Exit_Sub:
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-		lobj_control.setListInsertRow((vplng_row))
+		lobj_control.setListInsertRow(vplng_row)
 		setListPropInsertRow = True
 		
 		
@@ -1547,13 +1547,11 @@ ERR_trap:
 	
 	Public Function getListCellVisibled(ByVal vpstr_Field As String, ByVal vpstr_colfield As String) As Boolean
 		Dim lobj_control As z0control
-        Dim pbVisibel As Boolean
 		
 		On Error GoTo ERR_trap
 		
 		lobj_control = getControls(vpstr_Field)
-        pbVisibel = lobj_control.getListCellVisibled(vpstr_colfield)
-        getListCellVisibled = pbVisibel
+        getListCellVisibled = lobj_control.getListCellVisibled(vpstr_colfield)
 		
 		Exit Function
 ERR_trap: 
