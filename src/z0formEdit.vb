@@ -76,7 +76,7 @@ Friend Class z0formEdit
 
 		Dim lngDate As Integer
 		Dim lngWa As Integer
-		Dim lvcopNengouList() As Collection
+		Dim lvcolNengouList() As Collection
 		Dim lngNengouCount As Integer
 		Dim i As Integer
 		Dim lvcolNengou As Collection
@@ -85,15 +85,15 @@ Friend Class z0formEdit
 
 		lprocCnvSei2wa = False
 
-		If lvcls_server.getNengoInfos(lvcopNengouList) = False Then
+		If lvcls_server.getNengoInfos(lvcolNengouList) = False Then
 			lsetError(lvcls_server.getLastError)
 			Exit Function
 		End If
 
-		lngNengouCount = UBound(lvcopNengouList) + 1
+		lngNengouCount = UBound(lvcolNengouList) + 1
 
 		For i = 0 To lngNengouCount - 1
-			lvcolNengou = lvcopNengouList(i)
+			lvcolNengou = lvcolNengouList(i)
 			strStartdate = lvcolNengou.Item("startdate")
 			strEnddate = lvcolNengou.Item("enddate")
 			' This is a plain string comparison, so it orders dates correctly only while both
@@ -124,7 +124,7 @@ Friend Class z0formEdit
 
 		Dim lngDate As Integer
 		Dim lngWa As Integer
-		Dim lvcopNengouList() As Collection
+		Dim lvcolNengouList() As Collection
 		Dim lngNengouCount As Integer
 		Dim i As Integer
 		Dim lvcolNengou As Collection
@@ -141,15 +141,15 @@ Friend Class z0formEdit
 			Exit Function
 		End If
 
-		If lvcls_server.getNengoInfos(lvcopNengouList) = False Then
+		If lvcls_server.getNengoInfos(lvcolNengouList) = False Then
 			lsetError(lvcls_server.getLastError)
 			Exit Function
 		End If
 
-		lngNengouCount = UBound(lvcopNengouList) + 1
+		lngNengouCount = UBound(lvcolNengouList) + 1
 
 		For i = 0 To lngNengouCount - 1
-			lvcolNengou = lvcopNengouList(i)
+			lvcolNengou = lvcolNengouList(i)
 			' Only the first character is compared, so era codes are single characters.
 			If Mid(vpstr_wadate, 1, 1) = lvcolNengou.Item("cd") Then
 				strStartdate = lvcolNengou.Item("startdate")
@@ -240,8 +240,8 @@ Friend Class z0formEdit
 		Dim lngLen As Integer
 		Dim lngLimit As Integer
 		Dim lngRet As Integer
-		Dim objActiv As Object
-		Dim strAcvtivName As String
+		Dim objActive As Object
+		Dim strActiveName As String
 
 		leditAutoTab = False
 
@@ -249,17 +249,17 @@ Friend Class z0formEdit
 		' converted implicitly, so non-numeric text raises an InvalidCastException.
 		lngLimit = vpstr_params(1)
 
-		objActiv = Microsoft.VisualBasic.Compatibility.VB6.GetActiveControl()
+		objActive = Microsoft.VisualBasic.Compatibility.VB6.GetActiveControl()
 
-		If objActiv Is Nothing Then
+		If objActive Is Nothing Then
 			leditAutoTab = True
 			Exit Function
 		End If
 
-		strAcvtivName = UCase(objActiv.Name)
+		strActiveName = UCase(objActive.Name)
 		' Acts only while the watched field has focus, with names compared case-insensitively.
 		' Focus elsewhere is not an error and returns True.
-		If UCase(vpstr_params(0)) <> strAcvtivName Then
+		If UCase(vpstr_params(0)) <> strActiveName Then
 			leditAutoTab = True
 			Exit Function
 		End If
@@ -271,14 +271,14 @@ Friend Class z0formEdit
 			lngLen = lvcls_str.length(strTmp)
 			If lngLen >= lngLimit Then
 				' SendKeysステートメントは、UIスレッドでSendKeysが終了するまで待機に入り、隣のC#動作中のGUI操作ができなくなるため、
-				lngRet = lvcls_api.APIpostMessage(vpobj_form.thishwnd, LC_WM_KEYDOWN, 9, 0)
-				lngRet = lvcls_api.APIpostMessage(vpobj_form.thishwnd, LC_WM_KEYUP, 9, 0)
+				lngRet = lvcls_api.APIpostMessage(vpobj_form.thishwnd, LC_WM_KEYDOWN, Keys.Tab, 0)
+				lngRet = lvcls_api.APIpostMessage(vpobj_form.thishwnd, LC_WM_KEYUP, Keys.Tab, 0)
 			End If
 		Else
 			' PostMessage queues the key pair to the form window and returns at once, so the keys
 			' are handled after the current event finishes.
-			lngRet = lvcls_api.APIpostMessage(vpobj_form.thishwnd, LC_WM_KEYDOWN, 9, 0)
-			lngRet = lvcls_api.APIpostMessage(vpobj_form.thishwnd, LC_WM_KEYUP, 9, 0)
+			lngRet = lvcls_api.APIpostMessage(vpobj_form.thishwnd, LC_WM_KEYDOWN, Keys.Tab, 0)
+			lngRet = lvcls_api.APIpostMessage(vpobj_form.thishwnd, LC_WM_KEYUP, Keys.Tab, 0)
 		End If
 
 		leditAutoTab = True
@@ -298,14 +298,14 @@ Friend Class z0formEdit
 	Private Function leditCalcMultiply(ByRef vpobj_form As Object, ByRef vpobj_this As Object, _
 	  ByVal vpstr_key As String, ByVal vplng_paramcount As Integer, ByRef vpstr_params() As String) As Boolean
 
-		Dim lngValue As Double
+		Dim dblValue As Double
 		Dim lngCount As Integer
 		Dim strValue As String
 		Dim i As Integer
 
 		leditCalcMultiply = False
 
-		lngValue = 0.0#
+		dblValue = 0.0#
 
 		If vplng_paramcount > 0 Then
 			For i = 0 To vplng_paramcount - 1
@@ -318,14 +318,14 @@ Friend Class z0formEdit
 				End If
 
 				If i = 0 Then
-					lngValue = CDbl(strValue)
+					dblValue = CDbl(strValue)
 				Else
-					lngValue = lngValue * CDbl(strValue)
+					dblValue = dblValue * CDbl(strValue)
 				End If
 			Next i
 		End If
 
-		strValue = CStr(lngValue)
+		strValue = CStr(dblValue)
 		If lvcls_fld.setPropString(vpobj_form, vpobj_this, vpstr_key, strValue) = False Then
 			lsetError(lvcls_fld.getLastError)
 			Exit Function
@@ -352,7 +352,7 @@ Friend Class z0formEdit
 		Dim strValue As String
 		Dim strCnvMode As String
 		Dim strKeta As Short
-		Dim lngValue As Double
+		Dim dblValue As Double
 		Dim i As Integer
 
 		leditCalcFixedmultiply = False
@@ -363,7 +363,7 @@ Friend Class z0formEdit
 		' parameters, 0 is rounded and written.
 		strCnvMode = LCase(lvcls_fld.getPropString(vpobj_form, vpobj_this, vpstr_params(0)))
 		strKeta = Val(LCase(lvcls_fld.getPropString(vpobj_form, vpobj_this, vpstr_params(1))))
-		lngValue = 0.0#
+		dblValue = 0.0#
 
 		If vplng_paramcount > 0 Then
 			For i = 2 To vplng_paramcount - 1
@@ -374,16 +374,16 @@ Friend Class z0formEdit
 				End If
 
 				If i = 2 Then
-					lngValue = CDbl(strValue)
+					dblValue = CDbl(strValue)
 				Else
-					lngValue = lngValue * CDbl(strValue)
+					dblValue = dblValue * CDbl(strValue)
 				End If
 			Next
 		End If
 
-		lngValue = lvcls_str.roundValue(lngValue, strKeta, strCnvMode)
+		dblValue = lvcls_str.roundValue(dblValue, strKeta, strCnvMode)
 
-		strValue = CStr(lngValue)
+		strValue = CStr(dblValue)
 		If lvcls_fld.setPropString(vpobj_form, vpobj_this, vpstr_key, strValue) = False Then
 			lsetError(lvcls_fld.getLastError)
 			Exit Function
@@ -406,14 +406,14 @@ Friend Class z0formEdit
 	Private Function leditCalcMinus(ByRef vpobj_form As Object, ByRef vpobj_this As Object, _
 	  ByVal vpstr_key As String, ByVal vplng_paramcount As Integer, ByRef vpstr_params() As String) As Boolean
 
-		Dim lngValue As Double
+		Dim dblValue As Double
 		Dim lngCount As Integer
 		Dim strValue As String
 		Dim i As Integer
 
 		leditCalcMinus = False
 
-		lngValue = 0.0#
+		dblValue = 0.0#
 
 		If vplng_paramcount > 0 Then
 			For i = 0 To vplng_paramcount - 1
@@ -424,15 +424,15 @@ Friend Class z0formEdit
 				' subtracted from it. For example, "", "3" gives -3, and "10", "x", "4" gives 6.
 				If IsNumeric(strValue) = True Then
 					If i = 0 Then
-						lngValue = CDbl(strValue)
+						dblValue = CDbl(strValue)
 					Else
-						lngValue = lngValue - CDbl(strValue)
+						dblValue = dblValue - CDbl(strValue)
 					End If
 				End If
 			Next i
 		End If
 
-		strValue = CStr(lngValue)
+		strValue = CStr(dblValue)
 		If lvcls_fld.setPropString(vpobj_form, vpobj_this, vpstr_key, strValue) = False Then
 			lsetError(lvcls_fld.getLastError)
 			Exit Function
@@ -455,14 +455,14 @@ Friend Class z0formEdit
 	Private Function leditCalcAdd(ByRef vpobj_form As Object, ByRef vpobj_this As Object, _
 	  ByVal vpstr_key As String, ByVal vplng_paramcount As Integer, ByRef vpstr_params() As String) As Boolean
 
-		Dim lngValue As Double
+		Dim dblValue As Double
 		Dim lngCount As Integer
 		Dim strValue As String
 		Dim i As Integer
 
 		leditCalcAdd = False
 
-		lngValue = 0.0#
+		dblValue = 0.0#
 
 		If vplng_paramcount > 0 Then
 			For i = 0 To vplng_paramcount - 1
@@ -470,12 +470,12 @@ Friend Class z0formEdit
 
 				' Non-numeric entries are skipped. If none is numeric, the result is "0".
 				If IsNumeric(strValue) = True Then
-					lngValue = lngValue + CDbl(strValue)
+					dblValue = dblValue + CDbl(strValue)
 				End If
 			Next i
 		End If
 
-		strValue = CStr(lngValue)
+		strValue = CStr(dblValue)
 		If lvcls_fld.setPropString(vpobj_form, vpobj_this, vpstr_key, strValue) = False Then
 			lsetError(lvcls_fld.getLastError)
 			Exit Function
@@ -1360,7 +1360,7 @@ Friend Class z0formEdit
 	  ByVal vpstr_key As String, ByVal vplng_paramcount As Integer, ByRef vpstr_params() As String) As Boolean
 
 		Dim strSeidate As String
-		Dim strValue1 As Integer
+		Dim lngAge As Integer
 		Dim strValue2 As String
 
 		leditAge = False
@@ -1371,12 +1371,12 @@ Friend Class z0formEdit
 		' age.
 		If strSeidate <> "" Then
 
-			If lvcls_server.getAge(strSeidate, strValue1) = False Then
+			If lvcls_server.getAge(strSeidate, lngAge) = False Then
 				lsetError(lvcls_server.getLastError)
 				Exit Function
 			End If
 
-			strValue2 = CStr(strValue1)
+			strValue2 = CStr(lngAge)
 		End If
 
 		If lvcls_fld.setPropString(vpobj_form, vpobj_this, vpstr_key, strValue2) = False Then
@@ -2913,7 +2913,7 @@ Friend Class z0formEdit
 		' empty result and still returns True.
 		Dim lngDate As Integer
 		Dim lngWa As Integer
-		Dim lvcopNengouList() As Collection
+		Dim lvcolNengouList() As Collection
 		Dim lngNengouCount As Integer
 		Dim i As Integer
 		Dim lvcolNengou As Collection
@@ -2929,15 +2929,15 @@ Friend Class z0formEdit
 			Exit Function
 		End If
 
-		If lvcls_server.getNengoInfos(lvcopNengouList) = False Then
+		If lvcls_server.getNengoInfos(lvcolNengouList) = False Then
 			lsetError(lvcls_server.getLastError)
 			Exit Function
 		End If
 
-		lngNengouCount = UBound(lvcopNengouList) + 1
+		lngNengouCount = UBound(lvcolNengouList) + 1
 
 		For i = 0 To lngNengouCount - 1
-			lvcolNengou = lvcopNengouList(i)
+			lvcolNengou = lvcolNengouList(i)
 			If Mid(vpstr_wadate, 1, 1) = lvcolNengou.Item("cd") Then
 				strStartdate = lvcolNengou.Item("startdate")
 				strEnddate = lvcolNengou.Item("enddate")
