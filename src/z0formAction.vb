@@ -52,13 +52,13 @@ Friend Class z0formAction
 		obj_Instance = lvcls_fld.getObject_Renamed(lvcls_fld.getTargetClass(vpobj_form, vpobj_this, vpstr_key))
 		str_command1 = vpstr_params(0)
 		
-		Dim UBound_Renamed As Integer
-		UBound_Renamed = UBound(vpstr_params)
+		Dim lng_ubound As Integer
+		lng_ubound = UBound(vpstr_params)
 		' With ("save","a","b"), the command is "save" and the arguments are ("a","b"). With only
 		' the command present, the arguments stay Nothing.
-		If UBound_Renamed > 0 Then
-			ReDim str_params(UBound_Renamed - 1)
-			For i As Integer = 0 To UBound_Renamed - 1
+		If lng_ubound > 0 Then
+			ReDim str_params(lng_ubound - 1)
+			For i As Integer = 0 To lng_ubound - 1
 				str_params(i) = vpstr_params(1 + i)
 			Next i
 		End If
@@ -129,7 +129,7 @@ Friend Class z0formAction
 	Private Function lgetAllDefines(ByVal vpstr_filename As String, ByVal vpstr_section As String, ByRef rplng_count As Integer, ByRef rpcls_defines() As z0formActionInfo) As Boolean
 		
 		Dim idx As Integer
-		Dim sh_sts1, sh_sts2 As Short
+		Dim sh_parenstart, sh_parenend As Short
 		Dim str_defines() As String
 		Dim str_items() As String
 		Dim str_item As String
@@ -148,13 +148,13 @@ Friend Class z0formAction
 				rpcls_defines(idx).strKey = str_key(idx)
 				rpcls_defines(idx).lngParamCount = 0
 				str_item = str_defines(idx)
-				sh_sts1 = InStr(str_item, "(")
-				sh_sts2 = InStr(str_item, ")")
-				If sh_sts1 > 0 And sh_sts2 > 0 Then
-					Call lvcls_str.split_Renamed(Mid(str_item, sh_sts1 + 1, sh_sts2 - sh_sts1 - 1), ",", str_items)
+				sh_parenstart = InStr(str_item, "(")
+				sh_parenend = InStr(str_item, ")")
+				If sh_parenstart > 0 And sh_parenend > 0 Then
+					Call lvcls_str.split_Renamed(Mid(str_item, sh_parenstart + 1, sh_parenend - sh_parenstart - 1), ",", str_items)
 					rpcls_defines(idx).lngParamCount = UBound(str_items) + 1
 					rpcls_defines(idx).strParams = VB6.CopyArray(str_items)
-					rpcls_defines(idx).strCommand = Left(str_item, sh_sts1 - 1)
+					rpcls_defines(idx).strCommand = Left(str_item, sh_parenstart - 1)
 				Else
 					rpcls_defines(idx).strCommand = str_item
 				End If
@@ -258,16 +258,16 @@ Friend Class z0formAction
 		Dim lngCount As Integer
 		Dim clsDefines() As z0formActionInfo
 		Dim strFileName As String
-		Dim strDirectry As String
+		Dim strDirectory As String
 		
-		If Not lvcls_prop.getString("config", "action.dir", strDirectry, "", True) Then
+		If Not lvcls_prop.getString("config", "action.dir", strDirectory, "", True) Then
 			lsetError(lvcls_prop.getLastError)
 			Exit Function
 		End If
 		
 		' The directory is joined without a separator, so action.dir must end with one. For
 		' example, "actions\" and form Form1 give "actions\Form1-a.properties".
-		strFileName = strDirectry & lvcls_fld.getObject_Renamed(rpobj_form).Name & "-a.properties"
+		strFileName = strDirectory & lvcls_fld.getObject_Renamed(rpobj_form).Name & "-a.properties"
 		If Not lgetAllDefines(strFileName, vpstr_event, lngCount, clsDefines) Then
 			Exit Function
 		End If
