@@ -45,7 +45,7 @@ Friend Class z0errCheck
     '機能    ：
     '**********************************************
     Private Sub lsetErrorException()
-        lsetError("[Exception]" & Err.Description & Chr(13) & Chr(10) & Err.GetException.StackTrace)
+        lsetError("[Exception]" & Err.Description & vbCrLf & Err.GetException.StackTrace)
     End Sub
 
     '**********************************************
@@ -224,8 +224,8 @@ Friend Class z0errCheck
         ' two parameters but fail with three.
         Dim lvstr_value1 As String
         Dim lvstr_value2 As String
-        Dim lvdlb_value1 As Double
-        Dim lvdlb_value2 As Double
+        Dim lvdbl_value1 As Double
+        Dim lvdbl_value2 As Double
         Dim lvbln_num1 As Boolean
         Dim lvbln_num2 As Boolean
         Dim lvbln_greater As Boolean
@@ -235,16 +235,16 @@ Friend Class z0errCheck
         lvstr_value2 = lvcls_fld.getPropString(vpobj_form, vpobj_this, vpstr_params(vplng_paramindex + 1))
         If IsNumeric(lvstr_value1) Then
             lvbln_num1 = True
-            lvdlb_value1 = CDbl(lvstr_value1)
+            lvdbl_value1 = CDbl(lvstr_value1)
         Else
-            lvdlb_value1 = 0
+            lvdbl_value1 = 0
         End If
 
         If IsNumeric(lvstr_value2) Then
             lvbln_num2 = True
-            lvdlb_value2 = CDbl(lvstr_value2)
+            lvdbl_value2 = CDbl(lvstr_value2)
         Else
-            lvdlb_value2 = 0
+            lvdbl_value2 = 0
         End If
 
         lvbln_greater = True
@@ -258,9 +258,9 @@ Friend Class z0errCheck
         Do
             If lvbln_num1 And lvbln_num2 Then
                 If lvbln_greater Then
-                    If lvdlb_value1 > lvdlb_value2 Then Exit Do
+                    If lvdbl_value1 > lvdbl_value2 Then Exit Do
                 Else
-                    If lvdlb_value1 >= lvdlb_value2 Then Exit Do
+                    If lvdbl_value1 >= lvdbl_value2 Then Exit Do
                 End If
             End If
 
@@ -386,18 +386,18 @@ Friend Class z0errCheck
         Dim lvstr_value As String
         Dim lvstr_bottom As String
         Dim lvstr_top As String
-        Dim lvdlb_value As Double
-        Dim lvdlb_bottom As Double
-        Dim lvdlb_top As Double
+        Dim lvdbl_value As Double
+        Dim lvdbl_bottom As Double
+        Dim lvdbl_top As Double
         Dim lvbln_success As Boolean
 
         lvstr_value = lvcls_fld.getPropString(vpobj_form, vpobj_this, vpstr_params(vplng_paramindex + 0))
         lvstr_bottom = vpstr_params(vplng_paramindex + 1)
         lvstr_top = vpstr_params(vplng_paramindex + 2)
 
-        If IsNumeric(lvstr_value) Then lvdlb_value = CDbl(lvstr_value)
-        If IsNumeric(lvstr_bottom) Then lvdlb_bottom = CDbl(lvstr_bottom)
-        If IsNumeric(lvstr_top) Then lvdlb_top = CDbl(lvstr_top)
+        If IsNumeric(lvstr_value) Then lvdbl_value = CDbl(lvstr_value)
+        If IsNumeric(lvstr_bottom) Then lvdbl_bottom = CDbl(lvstr_bottom)
+        If IsNumeric(lvstr_top) Then lvdbl_top = CDbl(lvstr_top)
 
         lvbln_success = False
         Do
@@ -406,11 +406,11 @@ Friend Class z0errCheck
                 Exit Do
             End If
 
-            If lvstr_bottom <> "*" And lvdlb_value < lvdlb_bottom Then
+            If lvstr_bottom <> "*" And lvdbl_value < lvdbl_bottom Then
                 Exit Do
             End If
 
-            If lvstr_top <> "*" And lvdlb_value > lvdlb_top Then
+            If lvstr_top <> "*" And lvdbl_value > lvdbl_top Then
                 Exit Do
             End If
 
@@ -471,15 +471,15 @@ Friend Class z0errCheck
         ' "1.25" has 4 - 2 = 2 decimals, so it fails with a limit of 1; "12." has 0 decimals and
         ' passes even with a limit of 0.
         Dim lvstr_value As String
-        Dim lvsng_decimal_max As Short
-        Dim lvsng_decimal As Short
-        Dim lvsng_pos As Short
+        Dim lvint_decimal_max As Short
+        Dim lvint_decimal As Short
+        Dim lvint_pos As Short
         Dim lvstr_info As String
         Dim lvbln_success As Boolean
 
         lvstr_value = lvcls_fld.getPropString(vpobj_form, vpobj_this, vpstr_params(vplng_paramindex + 0))
         If vplng_paramcount - vplng_paramindex >= 2 Then
-            lvsng_decimal_max = Val(vpstr_params(vplng_paramindex + 1))
+            lvint_decimal_max = Val(vpstr_params(vplng_paramindex + 1))
         End If
 
         lvbln_success = False
@@ -491,10 +491,10 @@ Friend Class z0errCheck
 
             If Not IsNumeric(lvstr_value) Then Exit Do
 
-            lvsng_pos = InStr(1, lvstr_value, ".")
-            If lvsng_pos >= 1 Then
-                lvsng_decimal = Len(lvstr_value) - lvsng_pos
-                If lvsng_decimal > lvsng_decimal_max Then Exit Do
+            lvint_pos = InStr(1, lvstr_value, ".")
+            If lvint_pos >= 1 Then
+                lvint_decimal = Len(lvstr_value) - lvint_pos
+                If lvint_decimal > lvint_decimal_max Then Exit Do
             End If
 
             lvbln_success = True
@@ -505,8 +505,8 @@ Friend Class z0errCheck
             If vpbln_seterror Then
                 ' The hint in the message gives the limit when it is above 0, and otherwise says
                 ' no decimals are allowed.
-                If lvsng_decimal_max > 0 Then
-                    lvstr_info = "(小数" & lvsng_decimal_max & "桁まで)"
+                If lvint_decimal_max > 0 Then
+                    lvstr_info = "(小数" & lvint_decimal_max & "桁まで)"
                 Else
                     lvstr_info = "(小数なし)"
                 End If
@@ -1095,8 +1095,8 @@ Friend Class z0errCheck
         Dim lvstr_items() As String
         Dim lvstr_params() As String
         Dim lvlng_index As Integer
-        Dim lvsng_pos1 As Short
-        Dim lvsng_pos2 As Short
+        Dim lvint_pos1 As Short
+        Dim lvint_pos2 As Short
         Dim lvstr_key As String
         Dim lvstr_information As String
 
@@ -1125,17 +1125,17 @@ Friend Class z0errCheck
                 ' Parameters sit between the first "(" and the first ")". They are split on ":"
                 ' because "," already separates the items. Example: "required(a:b)" gives command
                 ' "required" with two parameters.
-                lvsng_pos1 = InStr(lvstr_information, "(")
-                lvsng_pos2 = InStr(lvstr_information, ")")
+                lvint_pos1 = InStr(lvstr_information, "(")
+                lvint_pos2 = InStr(lvstr_information, ")")
 
                 ' Without both brackets the whole item is the command, with no parameters. A "("
                 ' with no ")" leaves the bracket inside the command, and lcheckItem then rejects
                 ' it as undefined.
-                If lvsng_pos1 > 0 And lvsng_pos2 > 0 Then
-                    lvcls_str.split_Renamed(Mid(lvstr_information, lvsng_pos1 + 1, lvsng_pos2 - lvsng_pos1 - 1), ":", lvstr_params)
+                If lvint_pos1 > 0 And lvint_pos2 > 0 Then
+                    lvcls_str.split_Renamed(Mid(lvstr_information, lvint_pos1 + 1, lvint_pos2 - lvint_pos1 - 1), ":", lvstr_params)
                     rpcls_defines(lvlng_index).lngParamCount = UBound(lvstr_params) + 1
                     rpcls_defines(lvlng_index).strParams = VB6.CopyArray(lvstr_params)
-                    rpcls_defines(lvlng_index).strCommand = Left(lvstr_information, lvsng_pos1 - 1)
+                    rpcls_defines(lvlng_index).strCommand = Left(lvstr_information, lvint_pos1 - 1)
                 Else
                     rpcls_defines(lvlng_index).strCommand = lvstr_information
                 End If
