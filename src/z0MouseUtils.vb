@@ -11,7 +11,7 @@ Public Class z0MouseUtils
 
     ' メンバー変数
     Private lvobj_form As Object
-    Private lvlng_pointertype As Cursor
+    Private lvobj_cursor As Cursor
 
     Public Function name() As String
 
@@ -31,7 +31,7 @@ Public Class z0MouseUtils
         ' a per-form cursor.
         If lvobj_form Is Nothing Then
             lvobj_form = rpcls_form.thisObject
-            If Not lvobj_form Is Nothing Then lvlng_pointertype = lvobj_form.Cursor().Current
+            If Not lvobj_form Is Nothing Then lvobj_cursor = lvobj_form.Cursor().Current
         End If
         If Not lvobj_form Is Nothing Then
             lvobj_form.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
@@ -46,7 +46,7 @@ Public Class z0MouseUtils
     Public Function pointerNormal() As Boolean
 
         If Not lvobj_form Is Nothing Then
-            lvobj_form.Cursor.Current = lvlng_pointertype
+            lvobj_form.Cursor.Current = lvobj_cursor
             ' Cleared so the next pointerWait takes its form again.
             lvobj_form = Nothing
         End If

@@ -20,7 +20,7 @@ Partial Public Class z0baseGrid
 
       Dim objCell As DataGridViewCell
       Dim lstr_value As String
-      Dim lbln_temp As Boolean
+      Dim lbln_checked As Boolean
 
       objCell = Me(colNo - 1, rowNo - 1)
 
@@ -29,8 +29,8 @@ Partial Public Class z0baseGrid
          lstr_value = "0"
          Try
             If Not (objCell.Value Is Nothing) Then
-               lbln_temp = objCell.Value
-               If lbln_temp = True Then
+               lbln_checked = objCell.Value
+               If lbln_checked = True Then
                   lstr_value = "1"
                End If
             End If   '処理end
@@ -623,7 +623,7 @@ hell:
          bytes = System.Text.Encoding.GetEncoding("Shift_JIS").GetByteCount(eCtrl.Text)
          If (bytes > currentCell.MaxInputLength) Then
             accessor = New z0string
-            eCtrl.Text = accessor.leftValue(eCtrl.Text, CShort(currentCell.MaxInputLength))
+            eCtrl.Text = accessor.leftValue(eCtrl.Text, currentCell.MaxInputLength)
             ' Assigning Text resets the caret, so it is put back at the end to let typing
             ' continue.
             eCtrl.SelectionStart = eCtrl.TextLength

@@ -847,7 +847,7 @@ FILTER_END:
             Case LE_CTRLTYPE.eCheckbox
                 ' 0 is Unchecked. The change raises CheckStateChanged, which marks the form as
                 ' changed.
-                lvobj_checkbox.CheckState = CShort("0")
+                lvobj_checkbox.CheckState = CheckState.Unchecked
 
         End Select
 
@@ -1701,12 +1701,12 @@ ERROR_Renamed:
 
         Dim i_Rows As Integer
         Dim i_rowindex As Integer
-        Dim tmpobj As Object
+        Dim lobj_row As Object
 
         getListSelectrdRows = False
         i_Rows = 0
         i_rowindex = 0
-        tmpobj = Nothing
+        lobj_row = Nothing
 
         Select Case lvint_ctrl_type
             Case LE_CTRLTYPE.eSpread
@@ -1719,10 +1719,10 @@ ERROR_Renamed:
                 ' The array is sized 0 To count, one slot more than the rows it fills, and the
                 ' last slot stays 0. Callers go by vpint_Select_RowsCount, not by the array
                 ' length.
-                ReDim vplng_row_no(0 To +i_Rows)
+                ReDim vplng_row_no(0 To i_Rows)
 
-                For Each tmpobj In Me.lvobj_spread.SelectedRows
-                    vplng_row_no(i_rowindex) = tmpobj.index + +1
+                For Each lobj_row In Me.lvobj_spread.SelectedRows
+                    vplng_row_no(i_rowindex) = lobj_row.index + 1
                     i_rowindex = i_rowindex + 1
                 Next
         End Select
