@@ -257,7 +257,7 @@ Public Class z0repTool
                 If lcls_break.strNowKey <> "" Then
 
                     'エンド処理実行
-                    If Not ldoActionProc(CStr(lcls_break.strSecend)) Then
+                    If Not ldoActionProc(lcls_break.strSecend) Then
                         Exit Function
                     End If
 
@@ -279,7 +279,7 @@ Public Class z0repTool
                 If lcls_break.strNewKey <> "" Then
 
                     'ビギン処理実行
-                    If Not ldoActionProc(CStr(lcls_break.strSecbegin)) Then
+                    If Not ldoActionProc(lcls_break.strSecbegin) Then
                         Exit Function
                     End If
 
@@ -702,27 +702,27 @@ Public Class z0repTool
     Private Function leditDiv(ByVal vplng_paramcount As Integer, _
                               ByRef vpstr_params() As String) As Boolean
 
+        Dim lint_dividend As Integer
         Dim lint_divisor As Integer
-        Dim lint_reminder As Integer
-        Dim lstr_divisorkey As String
-        Dim lstr_reminderkey As String
+        Dim lstr_quotientkey As String
+        Dim lstr_remainderkey As String
 
-        lgetValKey(lstr_divisorkey, vpstr_params(2))
-        lgetValKey(lstr_reminderkey, vpstr_params(3))
+        lgetValKey(lstr_quotientkey, vpstr_params(2))
+        lgetValKey(lstr_remainderkey, vpstr_params(3))
         ' Param 0 is divided by param 1. The quotient goes to the "$" key in param 2 and the
         ' remainder to the one in param 3, so 17 and 5 give 3 and 2. Int rounds down, so -7 and 2
         ' give -4, while Mod keeps the sign of param 0 and gives -1.
-        lint_divisor = CInt(Val(getArgString(vpstr_params(0))))
-        lint_reminder = CInt(Val(getArgString(vpstr_params(1))))
+        lint_dividend = CInt(Val(getArgString(vpstr_params(0))))
+        lint_divisor = CInt(Val(getArgString(vpstr_params(1))))
         ' A zero in param 1 fails the command before either key is set.
-        If lint_reminder = 0 Then
+        If lint_divisor = 0 Then
             Call lsetError("コマンド｢div｣の除数が0です。")
             Exit Function
         End If
-        setValNumber(lstr_divisorkey, _
-                     Int(lint_divisor / lint_reminder))
-        setValNumber(lstr_reminderkey, _
-                     lint_divisor Mod lint_reminder)
+        setValNumber(lstr_quotientkey, _
+                     Int(lint_dividend / lint_divisor))
+        setValNumber(lstr_remainderkey, _
+                     lint_dividend Mod lint_divisor)
         leditDiv = True
 
     End Function
