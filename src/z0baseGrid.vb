@@ -81,8 +81,8 @@ Partial Public Class z0baseGrid
    ''' </summary>
    Public Sub setFieldNames(ByRef vpstr_names() As String)
 
-      Dim lint_cnt As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
-      Dim lint_size As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_cnt As Integer
+      Dim lint_size As Integer
 
       lvcol_fields = New Collection
       lvcol_revfields = New Collection
@@ -125,7 +125,7 @@ hell:
    Public Function getString(ByVal vplng_row As Integer, ByVal vpstr_field As String) As String
 
       Dim lstr_outvalue As String
-      Dim lint_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_col As Integer
 
       On Error GoTo hell
 
@@ -147,9 +147,9 @@ hell:
    ''' A value that is empty, not numeric or too large gives 0. "2.5" converts to 2, because VB
    ''' rounds half to even.
    ''' </summary>
-   Public Function getLong(ByVal vplng_row As Integer, ByVal vpstr_field As String) As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+   Public Function getLong(ByVal vplng_row As Integer, ByVal vpstr_field As String) As Integer
 
-      Dim llng_return As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim llng_return As Integer
 
       On Error GoTo hell
 
@@ -194,8 +194,8 @@ hell:
    ''' </summary>
    Public Sub setString(ByVal vplng_row As Integer, ByVal vpstr_field As String, ByVal vpstr_value As String)
 
-      Dim lint_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
-      Dim lint_row As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_col As Integer
+      Dim lint_row As Integer
 
       On Error GoTo hell
 
@@ -222,21 +222,21 @@ hell:
 
    Public Sub setLong(ByVal vplng_row As Integer, ByVal vpstr_field As String, ByVal vplng_value As Integer)
 
-      Dim lstr_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
-      Dim lint_row As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_col As Integer
+      Dim lint_row As Integer
 
       On Error GoTo hell
 
       '列を求める
-      lstr_col = Val(lvcol_fields.Item(vpstr_field))
+      lint_col = Val(lvcol_fields.Item(vpstr_field))
       If vplng_row < 1 Then
          '0は一括
          For lint_row = 1 To RowCount
-            lsetValue(lint_row, lstr_col, CStr(vplng_value))
+            lsetValue(lint_row, lint_col, CStr(vplng_value))
          Next
       Else
          '指定行にのみ
-         lsetValue(vplng_row, lstr_col, CStr(vplng_value))
+         lsetValue(vplng_row, lint_col, CStr(vplng_value))
       End If
 
 fin:
@@ -250,22 +250,22 @@ hell:
 
    Public Sub setDouble(ByVal vplng_row As Integer, ByVal vpstr_field As String, ByVal vpdbl_value As Double)
 
-      Dim lstr_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
-      Dim lint_row As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_col As Integer
+      Dim lint_row As Integer
 
       On Error GoTo hell
 
       '列を求める
-      lstr_col = Val(lvcol_fields.Item(vpstr_field))
+      lint_col = Val(lvcol_fields.Item(vpstr_field))
       If vplng_row < 1 Then
          '0は一括
          For lint_row = 1 To RowCount
             ' CStr formats with the current culture.
-            lsetValue(lint_row, lstr_col, CStr(vpdbl_value))
+            lsetValue(lint_row, lint_col, CStr(vpdbl_value))
          Next
       Else
          '指定行にのみ
-         lsetValue(vplng_row, lstr_col, CStr(vpdbl_value))
+         lsetValue(vplng_row, lint_col, CStr(vpdbl_value))
       End If
 
 fin:
@@ -320,8 +320,8 @@ hell:
    Public Sub addComboItems(ByVal vplng_row As Integer, ByVal vpstr_field As String, ByRef vplng_count As Integer, ByRef vpcol_objects() As Collection, ByVal vpstr_code As String, ByVal vpstr_name As String, ByVal vpbln_dispcode As Boolean)
 
       Dim lstr_value As String
-      Dim lint_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
-      Dim lint_cnt As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_col As Integer
+      Dim lint_cnt As Integer
       Dim lobj_col As Collection
       'データセットを使う//////////////
       Dim objDs As DataTable
@@ -358,13 +358,13 @@ hell:
    ''' </summary>
    Public Sub delCombo(ByVal vplng_row As Integer, ByVal vpstr_field As String)
 
-      Dim lstr_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_col As Integer
       Dim objCombo As DataGridViewComboBoxCell
 
       '列を求める
-      lstr_col = Val(lvcol_fields.Item(vpstr_field))
-      If TypeOf Me(lstr_col - 1, vplng_row - 1) Is DataGridViewComboBoxCell Then
-         objCombo = Me(lstr_col - 1, vplng_row - 1)
+      lint_col = Val(lvcol_fields.Item(vpstr_field))
+      If TypeOf Me(lint_col - 1, vplng_row - 1) Is DataGridViewComboBoxCell Then
+         objCombo = Me(lint_col - 1, vplng_row - 1)
          objCombo.Value = ""
          objCombo.DataSource = Nothing
          objCombo.ValueMember = ""
@@ -375,13 +375,13 @@ hell:
 
    Public Sub setActivate(ByVal vplng_row As Integer, ByVal vpstr_field As String)
 
-      Dim lstr_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_col As Integer
 
       On Error GoTo hell
 
       '列を求める
-      lstr_col = Val(lvcol_fields.Item(vpstr_field))
-      CurrentCell = Me(lstr_col - 1, vplng_row - 1)
+      lint_col = Val(lvcol_fields.Item(vpstr_field))
+      CurrentCell = Me(lint_col - 1, vplng_row - 1)
 
 fin:
       On Error GoTo 0
@@ -394,13 +394,13 @@ hell:
 
    Public Sub setColVisible(ByVal vpstr_field As String, ByVal vpbln_visible As Boolean)
 
-      Dim lstr_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_col As Integer
 
       On Error GoTo hell
 
       '列を求める
-      lstr_col = Val(lvcol_fields.Item(vpstr_field))
-      Columns(lstr_col - 1).Visible = vpbln_visible
+      lint_col = Val(lvcol_fields.Item(vpstr_field))
+      Columns(lint_col - 1).Visible = vpbln_visible
 
 fin:
       On Error GoTo 0
@@ -413,15 +413,15 @@ hell:
 
    Public Function getColNo(ByVal vpstr_field As String) As Integer
 
-      Dim llng_return As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
-      Dim lstr_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim llng_return As Integer
+      Dim lint_col As Integer
 
       On Error GoTo hell
 
       '列を求める
-      lstr_col = Val(lvcol_fields.Item(vpstr_field))
+      lint_col = Val(lvcol_fields.Item(vpstr_field))
 
-      llng_return = lstr_col
+      llng_return = lint_col
 
 fin:
       On Error GoTo 0
@@ -447,8 +447,8 @@ hell:
    ''' </summary>
    Public Sub setEnabled(ByVal vplng_row As Integer, ByVal vpstr_field As String, ByVal vplng_rowsize As Integer, ByVal vplng_colsize As Integer, ByVal vpbln_value As Boolean)
 
-      Dim lint_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
-      Dim lint_cnt As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_col As Integer
+      Dim lint_cnt As Integer
 
       On Error GoTo hell
 
@@ -518,25 +518,25 @@ hell:
 
    Public Sub setBackColor(ByVal vplng_row As Integer, ByVal vpstr_field As String, ByVal vpobj_color As System.Drawing.Color)
 
-      Dim lstr_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_col As Integer
 
       If vpstr_field <> "" Then
-         lstr_col = Val(lvcol_fields(vpstr_field))
+         lint_col = Val(lvcol_fields(vpstr_field))
       End If
 
-      Me(lstr_col - 1, vplng_row - 1).Style.BackColor = vpobj_color
+      Me(lint_col - 1, vplng_row - 1).Style.BackColor = vpobj_color
 
    End Sub
 
    Public Function getBackColor(ByVal vplng_row As Integer, ByVal vpstr_field As String) As System.Drawing.Color
 
-      Dim lstr_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_col As Integer
 
       If vpstr_field <> "" Then
-         lstr_col = Val(lvcol_fields(vpstr_field))
+         lint_col = Val(lvcol_fields(vpstr_field))
       End If
 
-      getBackColor = Me(lstr_col - 1, vplng_row - 1).Style.BackColor
+      getBackColor = Me(lint_col - 1, vplng_row - 1).Style.BackColor
 
    End Function
 
@@ -636,7 +636,7 @@ hell:
    ''' </summary>
    Public Function getComboItemCount(ByVal vplng_row As Integer, ByVal vpstr_field As String) As Integer
 
-      Dim lint_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_col As Integer
       Dim objCombo As DataGridViewComboBoxCell
 
       lint_col = Val(lvcol_fields.Item(vpstr_field))
@@ -652,10 +652,10 @@ hell:
    ''' </summary>
    Public Function getComboItems(ByVal vplng_row As Integer, ByVal vpstr_field As String) As String()
 
-      Dim lint_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_col As Integer
       Dim objCombo As DataGridViewComboBoxCell
       Dim lstr_names() As String = Nothing
-      Dim lint_cnt As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_cnt As Integer
 
       lint_col = Val(lvcol_fields.Item(vpstr_field))
       If TypeOf Me(lint_col - 1, vplng_row - 1) Is DataGridViewComboBoxCell Then
@@ -672,12 +672,12 @@ hell:
 
    Public Sub clearComboItems(ByVal vplng_row As Integer, ByVal vpstr_field As String)
 
-      Dim lstr_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_col As Integer
       Dim objCombo As DataGridViewComboBoxCell
 
-      lstr_col = Val(lvcol_fields.Item(vpstr_field))
-      If TypeOf Me(lstr_col - 1, vplng_row - 1) Is DataGridViewComboBoxCell Then
-         objCombo = Me(lstr_col - 1, vplng_row - 1)
+      lint_col = Val(lvcol_fields.Item(vpstr_field))
+      If TypeOf Me(lint_col - 1, vplng_row - 1) Is DataGridViewComboBoxCell Then
+         objCombo = Me(lint_col - 1, vplng_row - 1)
          objCombo.Items.Clear()
       End If
 
@@ -685,12 +685,12 @@ hell:
 
    Public Sub addComboItem(ByVal vplng_row As Integer, ByVal vpstr_field As String, ByVal vpobj_value As Object)
 
-      Dim lstr_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_col As Integer
       Dim objCombo As DataGridViewComboBoxCell
 
-      lstr_col = Val(lvcol_fields.Item(vpstr_field))
-      If TypeOf Me(lstr_col - 1, vplng_row - 1) Is DataGridViewComboBoxCell Then
-         objCombo = Me(lstr_col - 1, vplng_row - 1)
+      lint_col = Val(lvcol_fields.Item(vpstr_field))
+      If TypeOf Me(lint_col - 1, vplng_row - 1) Is DataGridViewComboBoxCell Then
+         objCombo = Me(lint_col - 1, vplng_row - 1)
          objCombo.Items.Add(vpobj_value)
       End If
 
@@ -698,12 +698,12 @@ hell:
 
    Public Sub delComboItem(ByVal vplng_row As Integer, ByVal vpstr_field As String, ByVal vpint_index As Integer)
 
-      Dim lstr_col As Integer 'TYPE_NOTE: long int->Integer; Approximate, comparison differently used
+      Dim lint_col As Integer
       Dim objCombo As DataGridViewComboBoxCell
 
-      lstr_col = Val(lvcol_fields.Item(vpstr_field))
-      If TypeOf Me(lstr_col - 1, vplng_row - 1) Is DataGridViewComboBoxCell Then
-         objCombo = Me(lstr_col - 1, vplng_row - 1)
+      lint_col = Val(lvcol_fields.Item(vpstr_field))
+      If TypeOf Me(lint_col - 1, vplng_row - 1) Is DataGridViewComboBoxCell Then
+         objCombo = Me(lint_col - 1, vplng_row - 1)
          objCombo.Items.RemoveAt(vpint_index)
       End If
 
