@@ -213,16 +213,16 @@ Friend Class z0comboUtils
     Public Function getListCode() As String
 
         Dim lvint_lp As Integer
-        Dim lvobj_return As String
+        Dim lvstr_return As String
 
         lvint_lp = lvobj_target.SelectedIndex
         ' SelectedIndex is -1 when nothing is selected, which passes this test; lgetCode then
         ' returns Nothing.
         If lvint_lp < lvobj_target.Items.Count Then
-            lvobj_return = lgetCode(lvint_lp)
+            lvstr_return = lgetCode(lvint_lp)
         End If
 
-        getListCode = lvobj_return
+        getListCode = lvstr_return
     End Function
     '
     '選択中アイテムの名称を取得する
@@ -230,14 +230,14 @@ Friend Class z0comboUtils
     Public Function getListName() As String
 
         Dim lvint_lp As Integer
-        Dim lvobj_return As String
+        Dim lvstr_return As String
 
         lvint_lp = lvobj_target.SelectedIndex
         If lvint_lp < lvobj_target.Items.Count Then
-            lvobj_return = lgetName(lvint_lp)
+            lvstr_return = lgetName(lvint_lp)
         End If
 
-        getListName = lvobj_return
+        getListName = lvstr_return
     End Function
 
     Private Sub Class_Terminate_Renamed()

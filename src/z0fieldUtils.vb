@@ -392,17 +392,17 @@ errorHandler:
 
     ' 文字列選択状態
     Public Sub selectedValue(ByRef rpobj_field As Object)
-        Dim lvstr_len As Integer
+        Dim lvlng_len As Integer
         Dim lvobj_field As TextBox
         ' Anything that is not a TextBox, a disabled box, or an empty box is left as it is.
         If TypeOf rpobj_field Is TextBox Then
             lvobj_field = rpobj_field
             If lvobj_field.Enabled Then
-                lvstr_len = Len(lvobj_field.Text)
-                If lvstr_len > 0 Then
+                lvlng_len = Len(lvobj_field.Text)
+                If lvlng_len > 0 Then
                     ' Selects the whole text, so for "abc" the start is 0 and the length is 3.
                     lvobj_field.SelectionStart = 0
-                    lvobj_field.SelectionLength = lvstr_len
+                    lvobj_field.SelectionLength = lvlng_len
                 End If
             End If
         End If

@@ -351,7 +351,7 @@ Friend Class z0formEdit
 		Dim lngCount As Integer
 		Dim strValue As String
 		Dim strCnvMode As String
-		Dim strKeta As Short
+		Dim intKeta As Short
 		Dim dblValue As Double
 		Dim i As Integer
 
@@ -362,7 +362,7 @@ Friend Class z0formEdit
 		' factors start at params(2). Val turns a non-numeric digit count into 0. With only two
 		' parameters, 0 is rounded and written.
 		strCnvMode = LCase(lvcls_fld.getPropString(vpobj_form, vpobj_this, vpstr_params(0)))
-		strKeta = Val(LCase(lvcls_fld.getPropString(vpobj_form, vpobj_this, vpstr_params(1))))
+		intKeta = Val(LCase(lvcls_fld.getPropString(vpobj_form, vpobj_this, vpstr_params(1))))
 		dblValue = 0.0#
 
 		If vplng_paramcount > 0 Then
@@ -381,7 +381,7 @@ Friend Class z0formEdit
 			Next
 		End If
 
-		dblValue = lvcls_str.roundValue(dblValue, strKeta, strCnvMode)
+		dblValue = lvcls_str.roundValue(dblValue, intKeta, strCnvMode)
 
 		strValue = CStr(dblValue)
 		If lvcls_fld.setPropString(vpobj_form, vpobj_this, vpstr_key, strValue) = False Then
@@ -2179,7 +2179,7 @@ Friend Class z0formEdit
 		Dim lvcls_message As New z0message
 		Dim strSubsystem As String
 		Dim strMessagecode As String
-		Dim strIsErrormessage As Boolean
+		Dim blnIsErrormessage As Boolean
 		Dim strMessage As String
 
 		leditMessage = False
@@ -2188,10 +2188,10 @@ Friend Class z0formEdit
 		strMessagecode = vpstr_params(1)
 		' params(2) is optional and converted to Boolean. When it is absent, False is passed.
 		If vplng_paramcount > 2 Then
-			strIsErrormessage = vpstr_params(2)
+			blnIsErrormessage = vpstr_params(2)
 		End If
 
-		strMessage = lvcls_message.getMessage(strSubsystem, strMessagecode, strIsErrormessage)
+		strMessage = lvcls_message.getMessage(strSubsystem, strMessagecode, blnIsErrormessage)
 
 		If lvcls_fld.setPropString(vpobj_form, vpobj_this, vpstr_key, strMessage) = False Then
 			lsetError(lvcls_fld.getLastError)
