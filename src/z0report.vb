@@ -181,13 +181,13 @@ Err_Handler:
         rPudtRpt.objSrc = objWkSrc
         lcmdOpenSrc = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdOpenSrc")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
 
@@ -229,13 +229,13 @@ Err_Handler:
 
         lcmdInitDst = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdInitDst")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
 
@@ -252,13 +252,13 @@ Err_Handler:
 
         lcmdSaveDst = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdSaveDst")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
 
@@ -275,13 +275,13 @@ Err_Handler:
 
         lcmdPrintDst = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdPrintDst")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
 
@@ -357,13 +357,13 @@ Err_Handler:
 
         lcmdNewPage = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdNewPage")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
 
@@ -389,13 +389,13 @@ Err_Handler:
 
         lcmdPageName = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdPageName")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
 
@@ -424,13 +424,13 @@ Err_Handler:
 
         lcmdImport = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdImport")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
     
@@ -452,13 +452,13 @@ Err_Handler:
 
         lcmdSetFirstPageNumber = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdSetFirstPageNumber")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
 
@@ -486,13 +486,13 @@ Err_Handler:
 
         lcmdSetValue = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdSetValue")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
     
@@ -519,13 +519,13 @@ Err_Handler:
 
         lcmdSetFormula = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "lcmdSetFormula")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
     
@@ -543,13 +543,13 @@ Err_Handler:
 
         lcmdCellsFit = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "lcmdSetFormula")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
 
@@ -589,13 +589,13 @@ Err_Handler:
 
         lcmdSetBorder = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdSetBorder")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
 
@@ -620,13 +620,13 @@ Err_Handler:
 
         lcmdSetHeader = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdSetHeader")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
     
@@ -651,13 +651,13 @@ Err_Handler:
 
         lcmdSetFooter = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdSetFooter")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
     
@@ -680,13 +680,13 @@ Err_Handler:
 
         lcmdVPageBreak = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdVPageBreak")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
 
@@ -709,13 +709,13 @@ Err_Handler:
 
         lcmdHPageBreak = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdHPageBreak")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
 
@@ -786,13 +786,13 @@ Err_Handler:
 
         lcmdFormatNormal = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdFormatNormal")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
 
@@ -838,13 +838,13 @@ Err_Handler:
 
         lcmdFormatSpecial = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdFormatSpecial")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
     
@@ -877,13 +877,13 @@ Err_Handler:
 
         lcmdFormatSpecialRow = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdFormatSpecialRow")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
     
@@ -916,13 +916,13 @@ Err_Handler:
 
         lcmdFormatSpecialCol = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdFormatSpecialCol")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
     '----------------------------------------------------------------------------------------------------
@@ -1936,13 +1936,13 @@ Err_Handler:
                     rPudtRpt.objSrc) Then Exit Function
         lcmdMatrixTransform = True
 
-Exit_Sub:
+Exit_Function:
         On Error GoTo 0
         Exit Function
 
 Err_Handler:
         Call ErrAction(rPudtRpt, "CmdMatrixTransform")
-        Resume Exit_Sub
+        Resume Exit_Function
 
     End Function
 
