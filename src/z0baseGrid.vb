@@ -58,7 +58,7 @@ Partial Public Class z0baseGrid
 
       objCell = Me(colNo - 1, rowNo - 1)
       If TypeOf objCell Is DataGridViewCheckBoxCell Then
-         objCell.Value = IIf(vpstr_value = "1", True, False)
+         objCell.Value = (vpstr_value = "1")
       ElseIf TypeOf objCell Is DataGridViewComboBoxCell Then
          objCombo = CType(objCell, DataGridViewComboBoxCell)
          ' A list without DataSource is replaced by the single value, so the value is always among
